@@ -959,7 +959,7 @@ Partial Friend Class frmMain
 50:         Dim PrintValidLog As New BusinessLogicLayer.SystemObjects.PrintValidLog
 60:         Dim oOrganism As New BusinessLogicLayer.SystemObjects.Organism
 70:         If oOrganism.GetOrganism(OrgCode) Then
-80:             If BusinessLogicLayer.SystemObjects.Isolate.IsolateExists(SampleID, oOrganism.Name) Then
+80:             If BusinessLogicLayer.SystemObjects.Isolate.IsolateExists(CDbl(SampleID), oOrganism.Name) Then
 90:                 blnAdd = False
 100:                If Not PrintValidLog.GetPrintValidLog(SampleID, "M") Then
 110:                    BusinessLogicLayer.SystemObjects.Isolate.Delete(SampleID, oOrganism.Name)
@@ -1157,7 +1157,7 @@ Partial Friend Class frmMain
 520:
         End Try
     End Sub
-    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         e.Cancel = True
     End Sub
 
