@@ -39,4 +39,14 @@ End Class
 
 Public Class KryptonDataGridView
     Inherits DataGridView
+
+    ' Mono's image cells paint only Image values; frmMain puts icons in its direction column.
+    Protected Overrides Sub OnCellFormatting(e As DataGridViewCellFormattingEventArgs)
+        Dim icon = TryCast(e.Value, System.Drawing.Icon)
+        If icon IsNot Nothing Then
+            e.Value = icon.ToBitmap()
+            e.FormattingApplied = True
+        End If
+        MyBase.OnCellFormatting(e)
+    End Sub
 End Class

@@ -1,0 +1,67 @@
+-- Example configuration: the connection settings point at this machine, then the profile lists,
+-- code mappings, organisms and comment settings that result filing reads.
+INSERT INTO Options (Description, Contents, UserName) VALUES
+ ('GeneExpertLocalIPAddressB', '127.0.0.1', ''), ('GeneExpertLocalPortB', '15001', ''),
+ ('GeneExpertRemoteIPAddressB', '127.0.0.1', ''), ('GeneExpertRemotePortB', '15002', ''),
+ ('GeneExpertAllowConnectionFromB', '127.0.0.1', ''),
+ ('SARSCV2PosQualifier', 'Detected', ''), ('SARSCV2IndQualifier', 'Presumptive', ''), ('SARSCV2NegQualifier', 'Not detected', ''),
+ ('SARSCV2PosMicroCSComment', 'SARS-CoV-2 RNA detected.', ''), ('SARSCV2PosMicroConsultantComment', 'Isolate the patient.', ''),
+ ('SARSCV2IndMicroCSComment', 'SARS-CoV-2 presumptive positive.', ''), ('SARSCV2IndMicroConsultantComment', 'Repeat sample advised.', ''),
+ ('SARSCV2NegMicroCSComment', 'SARS-CoV-2 RNA not detected.', ''), ('SARSCV2NegMicroConsultantComment', 'No action needed.', ''),
+ ('SARSCV2FailedMicroCSComment', 'Test failed, please resend.', ''),
+ ('SARSFLURSVPLUSPosQualifier', 'Detected (PLUS)', ''), ('SARSFLURSVPLUSIndQualifier', 'Presumptive (PLUS)', ''), ('SARSFLURSVPLUSNegQualifier', 'Not detected (PLUS)', ''),
+ ('SARSFLURSVPLUSPosMicroCSComment', 'Respiratory virus detected.', ''), ('SARSFLURSVPLUSPosMicroConsultantComment', 'Review infection control.', ''),
+ ('SARSFLURSVPLUSNegMicroCSComment', 'No respiratory virus detected.', ''), ('SARSFLURSVPLUSNegMicroConsultantComment', 'No isolation needed.', '');
+
+INSERT INTO Lists (Code, ListType, Text, ListOrder, InUse, [Default]) VALUES
+ ('MRSA', 'GeneXpertProfileMRSA', 'MRSA', 1, 1, ''),
+ ('COV2', 'GeneXpertProfileSARSCOV2', 'SARS-CoV-2', 1, 1, ''),
+ ('COV2PLUS', 'GeneXpertProfileSARSCOV2PLUS', 'SARS-CoV-2 PLUS', 1, 1, ''),
+ ('CPE', 'GeneXpertProfileCPESCREEN', 'CPE Screen', 1, 1, ''),
+ ('FLU', 'GeneXpertProfileFLUSCREEN', 'Flu Screen', 1, 1, ''),
+ ('NORO', 'GeneXpertProfileNOROVIRUS', 'Norovirus', 1, 1, ''),
+ ('VRE', 'GeneXpertProfileVRESCREEN', 'VRE Screen', 1, 1, ''),
+ ('CDIFF', 'GeneXpertProfileCDIFFSCREEN', 'C.diff Screen', 1, 1, ''),
+ ('INV', 'MicroResultsInvalid', 'INVALID', 1, 1, ''),
+ ('ERR', 'MicroResultsInvalid', 'ERROR', 2, 1, ''),
+ ('CDPOS', 'CDIFFPCR', 'Toxin gene detected', 1, 1, 'POS|Positive'),
+ ('CDNEG', 'CDIFFPCR', 'Toxin gene not detected', 2, 1, 'NEG|Negative'),
+ ('CD027', 'CDIFFPCRDETAIL', 'Ribotype 027 detected', 1, 1, ''),
+ ('CDNON027', 'CDIFFPCRDETAIL', 'Non-027 ribotype', 2, 1, ''),
+ ('CDDETNEG', 'CDIFFPCRDETAIL', 'Not applicable', 3, 1, '');
+
+INSERT INTO AnalyserTestCodeMapping (NetAcquireTestCode, EquipmentAnalyserCode, TestName, AnalyserName, Department) VALUES
+ ('MRSAD', 'MRSAND', 'MRSA detected', 'GeneExpert', 'Micro'), ('MRSAN', 'NMR1', 'MRSA not detected', 'GeneExpert', 'Micro'),
+ ('COVP', 'COV2POS', 'SARS-CoV-2 detected', 'GeneExpert', 'Micro'), ('COVI', 'COV2IND', 'SARS-CoV-2 presumptive', 'GeneExpert', 'Micro'),
+ ('COVN', 'COV2NEG', 'SARS-CoV-2 not detected', 'GeneExpert', 'Micro'),
+ ('FLUAP', 'IAP', 'Influenza A detected', 'GeneExpert', 'Micro'), ('FLUAN', 'IAN', 'Influenza A not detected', 'GeneExpert', 'Micro'),
+ ('FLUBP', 'IBP', 'Influenza B detected', 'GeneExpert', 'Micro'), ('FLUBN', 'IBN', 'Influenza B not detected', 'GeneExpert', 'Micro'),
+ ('RSVP', 'IRP', 'RSV detected', 'GeneExpert', 'Micro'), ('RSVNEG', 'RSVN', 'RSV not detected', 'GeneExpert', 'Micro'),
+ ('CPEP', 'PCR2', 'CPE detected', 'GeneExpert', 'Micro'), ('CPEN', 'CFN', 'CPE not detected', 'GeneExpert', 'Micro'),
+ ('NORN', 'NN', 'Norovirus not detected', 'GeneExpert', 'Micro'), ('NORP1', 'NP1', 'Norovirus GI detected', 'GeneExpert', 'Micro'),
+ ('NORP2', 'NP2', 'Norovirus GII detected', 'GeneExpert', 'Micro'), ('NORP12', 'NP12', 'Norovirus GI and GII detected', 'GeneExpert', 'Micro'),
+ ('VREN', 'VDN', 'VRE not detected', 'GeneExpert', 'Micro'), ('VREP', 'PCR1', 'vanA detected', 'GeneExpert', 'Micro'),
+ ('CDPOS', 'PCRPOS', 'C. diff PCR positive', 'GeneExpert', 'Micro'), ('CDNEG', 'PCRNEG', 'C. diff PCR negative', 'GeneExpert', 'Micro'),
+ ('CD027', 'PCRDET027', '027 detected', 'GeneExpert', 'Micro'), ('CDNON027', 'PCRDETNON027', 'Non-027', 'GeneExpert', 'Micro'),
+ ('CDDETNEG', 'PCRDETNEG', 'No detail', 'GeneExpert', 'Micro');
+
+INSERT INTO Organisms (Name, GroupName, ListOrder, Code, ShortName, ReportName) VALUES
+ ('MRSA DNA detected', 'Staphylococcus', 1, 'MRSAD', 'MRSA', 'MRSA DNA detected'),
+ ('MRSA DNA not detected', 'Staphylococcus', 2, 'MRSAN', 'NoMRSA', 'MRSA DNA not detected'),
+ ('SARS-CoV-2 RNA detected', 'Virus', 1, 'COVP', 'COV2', 'SARS-CoV-2 RNA detected'),
+ ('SARS-CoV-2 presumptive', 'Virus', 2, 'COVI', 'COV2?', 'SARS-CoV-2 presumptive'),
+ ('SARS-CoV-2 RNA not detected', 'Virus', 3, 'COVN', 'NoCOV2', 'SARS-CoV-2 RNA not detected'),
+ ('Influenza A detected', 'Virus', 4, 'FLUAP', 'FluA', 'Influenza A detected'),
+ ('Influenza A not detected', 'Virus', 5, 'FLUAN', 'NoFluA', 'Influenza A not detected'),
+ ('Influenza B detected', 'Virus', 6, 'FLUBP', 'FluB', 'Influenza B detected'),
+ ('Influenza B not detected', 'Virus', 7, 'FLUBN', 'NoFluB', 'Influenza B not detected'),
+ ('RSV detected', 'Virus', 8, 'RSVP', 'RSV', 'RSV detected'),
+ ('RSV not detected', 'Virus', 9, 'RSVNEG', 'NoRSV', 'RSV not detected'),
+ ('CPE gene detected', 'Enterobacterales', 1, 'CPEP', 'CPE', 'CPE gene detected'),
+ ('CPE not detected', 'Enterobacterales', 2, 'CPEN', 'NoCPE', 'CPE not detected'),
+ ('Norovirus not detected', 'Virus', 10, 'NORN', 'NoNoro', 'Norovirus not detected'),
+ ('Norovirus GI detected', 'Virus', 11, 'NORP1', 'NoroGI', 'Norovirus GI detected'),
+ ('Norovirus GII detected', 'Virus', 12, 'NORP2', 'NoroGII', 'Norovirus GII detected'),
+ ('Norovirus GI and GII detected', 'Virus', 13, 'NORP12', 'NoroGI+II', 'Norovirus GI and GII detected'),
+ ('VRE not detected', 'Enterococcus', 1, 'VREN', 'NoVRE', 'VRE not detected'),
+ ('vanA VRE detected', 'Enterococcus', 2, 'VREP', 'VRE', 'vanA VRE detected');
