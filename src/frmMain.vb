@@ -1249,7 +1249,7 @@ Partial Friend Class frmMain
 30:         OptionSettings.SaveOptionSetting("GeneExpertLocalPortB", Me.txtGeneExpertLocalPort.Text, "")
 40:         OptionSettings.SaveOptionSetting("GeneExpertRemoteIPAddressB", Me.txtGeneExpertRemoteIPAddress.Text, "")
 50:         OptionSettings.SaveOptionSetting("GeneExpertRemotePortB", Me.txtGeneExpertRemotePort.Text, "")
-60:         OptionSettings.SaveOptionSetting("GeneExpertAllowConnectionFromB", Me.txtGeneExpertRemoteIPAddress.Text, "")
+60:         OptionSettings.SaveOptionSetting("GeneExpertAllowConnectionFromB", Me.txtAllowConnection.Text, "")
 70:         MsgBox("Please restart application for new changes to take effect.", vbInformation)
 80:
         Catch ex As Exception
