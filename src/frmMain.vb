@@ -612,6 +612,7 @@ Partial Friend Class frmMain
                     End If
 1000:
                 End If
+            strTestCode = ""
 1010:           For Each Result As ResultRecord In ResultCollection
 1020:               If Result.Result.ToUpper = "POSITIVE" Or Result.Result.ToUpper = "POS" Then
 1030:                   If Result.Code.ToUpper = "FLUA" Then
