@@ -9,16 +9,11 @@ Public Class FilingTests
     Private Const Offset As Double = 200000000000
 
     Private Shared Sub Send(ParamArray messages As String())
-        Dim form = OpenForm()
-        Try
-            Using analyser As New TestAnalyser(15001)
-                For Each message In messages
-                    analyser.SendMessage(message)
-                Next
-            End Using
-        Finally
-            CloseForm(form)
-        End Try
+        WithAnalyser(Sub(form, analyser)
+            For Each message In messages
+                analyser.SendMessage(message)
+            Next
+        End Sub)
     End Sub
 
     <Fact>

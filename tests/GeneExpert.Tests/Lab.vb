@@ -50,6 +50,19 @@ Friend Module Lab
         Return form
     End Function
 
+    ''' <summary>Opens the form, connects the test analyser to its listener, runs the test, closes both.</summary>
+    Public Sub WithAnalyser(test As Action(Of frmMain, TestAnalyser))
+        Dim form = OpenForm()
+        Try
+            Using analyser As New TestAnalyser(15001)
+                Assert.True(Pump(Function() form.hostsComboBox.Items.Count = 1))
+                test(form, analyser)
+            End Using
+        Finally
+            CloseForm(form)
+        End Try
+    End Sub
+
     Public Sub CloseForm(form As frmMain)
         form.server.Dispose()
         form.client.Dispose()

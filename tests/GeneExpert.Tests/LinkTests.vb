@@ -69,70 +69,54 @@ Public Class LinkTests
 
     <Fact>
     Public Sub AstmExchangeIsAcknowledgedAndLoggedNewestFirst()
-        Dim form = OpenForm()
-        Try
-            Using analyser As New TestAnalyser(15001)
-                Assert.True(Pump(Function() form.hostsComboBox.Items.Count = 1))
-                Assert.Equal(ACK, analyser.Send(ENQ))
-                Dim frame1 = Frame(1, "H|\^&|||GeneXpert^ASTM" & vbCr, False)
-                Assert.Equal(ACK, analyser.Send(frame1))
-                Assert.Null(analyser.Send(EOT, 0.5))
-                Assert.Equal({"Received from client : EOT", "Sent to client: ACK", "Received from client : " & frame1,
-                              "Sent to client: ACK", "Received from client : ENQ"}, Messages(form).Take(5))
+        WithAnalyser(Sub(form, analyser)
+            Assert.Equal(ACK, analyser.Send(ENQ))
+            Dim frame1 = Frame(1, "H|\^&|||GeneXpert^ASTM" & vbCr, False)
+            Assert.Equal(ACK, analyser.Send(frame1))
+            Assert.Null(analyser.Send(EOT, 0.5))
+            Assert.Equal({"Received from client : EOT", "Sent to client: ACK", "Received from client : " & frame1,
+                          "Sent to client: ACK", "Received from client : ENQ"}, Messages(form).Take(5))
 
-                Dim received = Task.Run(Function()
-                                            Dim buffer(99) As Byte
-                                            Dim count = analyser.Client.GetStream().Read(buffer, 0, 100)
-                                            analyser.Client.GetStream().Write({6}, 0, 1)
-                                            Return New String(buffer.Take(count).Select(Function(b) ChrW(b)).ToArray())
-                                        End Function)
-                Assert.True(form.SendMessageToClient("Q|1"))
-                Assert.Equal(STX & "Q|1" & vbCr & ETX & "0E" & vbCrLf, received.Result)
+            Dim received = Task.Run(Function()
+                                        Dim buffer(99) As Byte
+                                        Dim count = analyser.Client.GetStream().Read(buffer, 0, 100)
+                                        analyser.Client.GetStream().Write({6}, 0, 1)
+                                        Return New String(buffer.Take(count).Select(Function(b) ChrW(b)).ToArray())
+                                    End Function)
+            Assert.True(form.SendMessageToClient("Q|1"))
+            Assert.Equal(STX & "Q|1" & vbCr & ETX & "0E" & vbCrLf, received.Result)
 
-                For i = 1 To 30
-                    analyser.Send(ENQ)
-                Next
-                Assert.Equal(50, Messages(form).Count)
-                Assert.Equal("Sent to client: ACK", Messages(form)(0))
-            End Using
-        Finally
-            CloseForm(form)
-        End Try
+            For i = 1 To 30
+                analyser.Send(ENQ)
+            Next
+            Assert.Equal(50, Messages(form).Count)
+            Assert.Equal("Sent to client: ACK", Messages(form)(0))
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub AMessageCutOverSeveralFramesIsJoinedBeforeItIsFiled()
-        Dim form = OpenForm()
-        Try
-            Using analyser As New TestAnalyser(15001)
-                Dim message = ResultMessage("40001", "MRSA", "MRSA", "POSITIVE")
-                Assert.Equal(ACK, analyser.Send(ENQ))
-                Assert.Equal(ACK, analyser.Send(Frame(1, message.Substring(0, 30), False)))
-                Assert.Equal(ACK, analyser.Send(Frame(2, message.Substring(30, 40), False)))
-                Assert.Equal(ACK, analyser.Send(Frame(3, message.Substring(70), True), 20))
-                Assert.Equal({"MRSA DNA detected|"}, IsolatesOf(200000040001))
-            End Using
-        Finally
-            CloseForm(form)
-        End Try
+        WithAnalyser(Sub(form, analyser)
+            Dim message = ResultMessage("40001", "MRSA", "MRSA", "POSITIVE")
+            Assert.Equal(ACK, analyser.Send(ENQ))
+            Assert.Equal(ACK, analyser.Send(Frame(1, message.Substring(0, 30), False)))
+            Assert.Equal(ACK, analyser.Send(Frame(2, message.Substring(30, 40), False)))
+            Assert.Equal(ACK, analyser.Send(Frame(3, message.Substring(70), True), 20))
+            Assert.Equal({"MRSA DNA detected|"}, IsolatesOf(200000040001))
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub EotAndEnqInOneChunkStartANewMessageAndDropThePartOne()
-        Dim form = OpenForm()
-        Try
-            Using analyser As New TestAnalyser(15001)
-                Dim partOne = ResultMessage("40011", "MRSA", "MRSA", "POSITIVE")
-                Assert.Equal(ACK, analyser.Send(ENQ))
-                Assert.Equal(ACK, analyser.Send(Frame(1, partOne.Substring(0, partOne.IndexOf("L|")), False)))
-                Assert.Equal(ACK, analyser.Send(EOT & ENQ))
-                Assert.Equal(ACK, analyser.Send(Frame(1, ResultMessage("40012", "MRSA", "MRSA", "NEGATIVE"), True), 20))
-                Assert.Equal({"MRSA DNA not detected|"}, IsolatesOf(200000040012))
-                Assert.Empty(IsolatesOf(200000040011))
-            End Using
-        Finally
-            CloseForm(form)
-        End Try
+        WithAnalyser(Sub(form, analyser)
+            Dim partOne = ResultMessage("40011", "MRSA", "MRSA", "POSITIVE")
+            Assert.Equal(ACK, analyser.Send(ENQ))
+            Assert.Equal(ACK, analyser.Send(Frame(1, partOne.Substring(0, partOne.IndexOf("L|")), False)))
+            Assert.Equal(ACK, analyser.Send(EOT & ENQ))
+            Assert.Equal(ACK, analyser.Send(Frame(1, ResultMessage("40012", "MRSA", "MRSA", "NEGATIVE"), True), 20))
+            Assert.Equal({"MRSA DNA not detected|"}, IsolatesOf(200000040012))
+            Assert.Empty(IsolatesOf(200000040011))
+        End Sub)
     End Sub
 
     <Fact>
