@@ -1,7 +1,8 @@
 ' SQL Server stand-in: runs a T-SQL batch on SQLite (Mono.Data.Sqlite) and returns the TDS
 ' tokens of its results. It bends only what the program sends and SQLite does not take: the
 ' [dbo]. prefix, IF [NOT] EXISTS (SELECT ...) ... ELSE ..., and 'dd/MMM/yyyy HH:mm:ss' date
-' literals, which are stored as ISO text so that they read back as dates.
+' literals, which are stored as ISO text so that they read back as dates; a day, month and year
+' literal in another language's month names or separators is refused, as SQL Server refuses it.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -141,14 +142,13 @@ Public Class SqlRunner
 
     Private Shared Function Bend(sql As String) As String
         sql = Regex.Replace(sql, "\[dbo\]\.|\bdbo\.", "", RegexOptions.IgnoreCase)
-        Return Regex.Replace(sql, "'(\d{1,2}/[A-Za-z]{3}/\d{4} \d{1,2}:\d{2}:\d{2})'",
+        Return Regex.Replace(sql, "'(\d{1,2}[/.-]\p{L}+\.?[/.-]\d{4} \d{1,2}:\d{2}:\d{2})'",
             Function(m)
                 Dim value As Date
-                If Date.TryParseExact(m.Groups(1).Value, "d/MMM/yyyy H:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.None, value) OrElse
-                   Date.TryParseExact(m.Groups(1).Value, "d/MMM/yyyy H:mm:ss", CultureInfo.CurrentCulture, DateTimeStyles.None, value) Then
+                If Date.TryParseExact(m.Groups(1).Value, "d/MMM/yyyy H:mm:ss", CultureInfo.InvariantCulture, DateTimeStyles.None, value) Then
                     Return "'" & value.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
                 End If
-                Return m.Value
+                Throw New FormatException("Conversion failed when converting date and/or time from character string.")
             End Function)
     End Function
 End Class

@@ -1,4 +1,4 @@
-' SQL Server stand-in: writes TDS tokens (LOGINACK, COLMETADATA, ROW, DONE, ERROR).
+' SQL Server stand-in: writes TDS tokens (ENVCHANGE, LOGINACK, COLMETADATA, ROW, DONE, ERROR).
 Public Enum ColumnKind
     NVarChar
     Int
@@ -24,6 +24,9 @@ Public Class TokenWriter
 
     Public Sub LoginAck()
         Const name As String = "SQL Server stand-in"
+        ' ENVCHANGE 7 first: the server's collation (LCID 1033, as in the nvarchar columns), which
+        ' SqlClient needs to find a column whose name is asked for in another letter case.
+        _w.Write(New Byte() {&HE3, 8, 0, 7, 5, 9, 4, &HD0, 0, &H34, 0})
         _w.Write(CByte(&HAD))
         _w.Write(CUShort(1 + 4 + 1 + name.Length * 2 + 4))
         _w.Write(CByte(1))
