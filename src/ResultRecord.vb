@@ -259,8 +259,8 @@ Public Class ResultRecord
                     End If
                     ErrorLocation = 440
                     ' The first 12 characters are read as yyyyMMddHHmm. For example, 201910071231
-                    ' is rebuilt as 07/10/2019 12:31 and stored as 07/Oct/2019 12:31:00. CDate
-                    ' reads the rebuilt text using the current culture's date order. The parameter
+                    ' is rebuilt as 07/10/2019 12:31 and stored as 07/Oct/2019 12:31:00. The
+                    ' rebuilt text is read day first whatever the culture's date order. The parameter
                     ' s is overwritten here, so it no longer holds the whole record.
                     If Len(ARecordArr(12)) >= 12 Then
                         ErrorLocation = 450
@@ -279,7 +279,7 @@ Public Class ResultRecord
                         ErrorLocation = 500
                         RunDT_Temp = RunDT_Temp & Mid(s, 11, 2)
                         ErrorLocation = 510
-                        m_RunDateTime = Format(CDate(RunDT_Temp), "dd/MMM/yyyy HH:mm:ss")
+                        m_RunDateTime = Format(Date.ParseExact(RunDT_Temp, "dd/MM/yyyy HH:mm", CultureInfo.InvariantCulture), "dd/MMM/yyyy HH:mm:ss")
                         ErrorLocation = 520
                     End If
                     ErrorLocation = 530

@@ -15,12 +15,12 @@ Module modTrace
         Try
 30:
             ' The message is cut to 3980 characters before quotes are doubled. The month
-            ' abbreviation in DateTime follows the current culture.
+            ' abbreviation in DateTime is English, whatever the culture.
             strSQL = "INSERT INTO TraceGeneExpert (" & _
                 "    Trace, DateTime, Analyser, SampleID ) " & _
                 "  VALUES  (" & _
                 "'" & AddTicks(Left(strTraceMessage, 3980)) & "', " & _
-                "'" & Format$(Now, "dd/MMM/yyyy HH:mm:ss") & "', " & _
+                "'" & Now.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', " & _
                 "          'GeneExpert', " & _
                 "           '" & Replace(SampleID, "'", "''") & "') "
 40:

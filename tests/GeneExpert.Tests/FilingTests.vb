@@ -1,3 +1,5 @@
+Imports System.Globalization
+Imports System.Threading
 Imports GeneExpert.BusinessLogicLayer.SystemObjects
 Imports Xunit
 
@@ -155,5 +157,18 @@ Public Class FilingTests
             Assert.True(isolate.Save(IsolateBelriza.ESaveAction.ESaveActionAdd))
         Next
         Assert.Equal(3, IsolateBelriza.GetMaxIsolateNumber("30001"))
+    End Sub
+
+    <Fact>
+    Public Sub FilingUnderAnotherLanguageStoresTheIsolateAndComments()
+        Dim culture = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Try
+            Send(ResultMessage("20081", "SARS-CoV-2", "SARS-CoV-2", "POSITIVE"))
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal({"SARS-CoV-2 RNA detected|Detected"}, IsolatesOf(Offset + 20081))
+        Assert.Equal("SARS-CoV-2 RNA detected.", CommentOf(Offset + 20081, "MicroCS"))
     End Sub
 End Class

@@ -1,5 +1,7 @@
+Imports System.Globalization
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Threading
 Imports System.Threading.Tasks
 Imports Xunit
 
@@ -117,6 +119,19 @@ Public Class LinkTests
             Assert.Equal({"MRSA DNA not detected|"}, IsolatesOf(200000040012))
             Assert.Empty(IsolatesOf(200000040011))
         End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AResultRecordsRunTimeIsReadDayFirstWhateverTheCulture()
+        Dim culture = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
+        Try
+            Dim record As New ResultRecord
+            record.Parse("R|1|MRSA|||POSITIVE|||||||201910071231|||^A")
+            Assert.Equal("07/Oct/2019 12:31:00", record.RunDateTime)
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>

@@ -171,18 +171,18 @@ Namespace BusinessLogicLayer.SystemObjects
             ' reaches ExecuteNonQuery.
             Select Case SaveAction
                 Case ESaveAction.ESaveActionAdd
-                    ' The date goes in as text in "dd/MMM/yyyy HH:mm:ss" form. MMM is the month
-                    ' abbreviation of the current culture, so the server must be able to parse
-                    ' that text back into a date.
+                    ' The date goes in as text in "dd/MMM/yyyy HH:mm:ss" form. MMM is the English
+                    ' month abbreviation whatever the culture, so the server can parse that text
+                    ' back into a date.
                     sqlQuery = "INSERT INTO [dbo].[AnalyserTestCodeMapping] ([NetAcquireTestCode], [EquipmentAnalyserCode], [TestName], [AnalyserName], [DateTimeOfRecord], [Department]) " &
-                         " VALUES ('" & AddTicks(NetAcquireTestCode) & "', '" & AddTicks(EquipmentAnalyserCode) & "', '" & AddTicks(TestName) & "', '" & AddTicks(AnalyserName) & "', '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss") & "', '" & AddTicks(Department) & "') "
+                         " VALUES ('" & AddTicks(NetAcquireTestCode) & "', '" & AddTicks(EquipmentAnalyserCode) & "', '" & AddTicks(TestName) & "', '" & AddTicks(AnalyserName) & "', '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & AddTicks(Department) & "') "
 
                 Case ESaveAction.ESaveActionUpdate
                     ' The WHERE clause uses the same EquipmentAnalyserCode that is written in SET,
                     ' so an update cannot change a row's analyser code. It rewrites every column
                     ' of each row that already holds that code.
                     sqlQuery = "UPDATE [dbo].[AnalyserTestCodeMapping] SET " &
-                        "[NetAcquireTestCode] = '" & AddTicks(NetAcquireTestCode) & "', [EquipmentAnalyserCode] = '" & AddTicks(EquipmentAnalyserCode) & "', [TestName] = '" & AddTicks(TestName) & "', [AnalyserName] = '" & AddTicks(AnalyserName) & "', [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss") & "', [Department] = '" & AddTicks(Department) & "' WHERE [EquipmentAnalyserCode] = '" & AddTicks(EquipmentAnalyserCode) & "' "
+                        "[NetAcquireTestCode] = '" & AddTicks(NetAcquireTestCode) & "', [EquipmentAnalyserCode] = '" & AddTicks(EquipmentAnalyserCode) & "', [TestName] = '" & AddTicks(TestName) & "', [AnalyserName] = '" & AddTicks(AnalyserName) & "', [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', [Department] = '" & AddTicks(Department) & "' WHERE [EquipmentAnalyserCode] = '" & AddTicks(EquipmentAnalyserCode) & "' "
 
             End Select
 

@@ -205,11 +205,11 @@ Public Class Isolate
                 ' HealthLink is a Boolean converted to its string form before being quoted, so the
                 ' column receives the text True or False.
                 SQL = "INSERT INTO [dbo].[Isolates] ([SampleID], [IsolateNumber], [OrganismGroup], [OrganismName], [Qualifier], [HealthLink], [UserName], [RecordDateTime]) " & _
-                    " VALUES (" & SampleID & ", " & IsolateNumber & ", '" & AddTicks(OrganismGroup) & "', '" & AddTicks(OrganismName) & "', '" & AddTicks(Qualifier) & "', '" & AddTicks(HealthLink) & "', '" & AddTicks(UserName) & "', '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "') "
+                    " VALUES (" & SampleID & ", " & IsolateNumber & ", '" & AddTicks(OrganismGroup) & "', '" & AddTicks(OrganismName) & "', '" & AddTicks(Qualifier) & "', '" & AddTicks(HealthLink) & "', '" & AddTicks(UserName) & "', '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "') "
             Case 1
                 ' SampleID and IsolateNumber appear both in SET and in WHERE with the same values,
                 ' so an update can never move a record to another key.
-                SQL = "UPDATE [dbo].[Isolates] SET [SampleID] = " & SampleID & ", [IsolateNumber] = " & IsolateNumber & ", [OrganismGroup] = '" & AddTicks(OrganismGroup) & "', [OrganismName] = '" & AddTicks(OrganismName) & "', [Qualifier] = '" & AddTicks(Qualifier) & "', [HealthLink] = '" & AddTicks(HealthLink) & "', [UserName] = '" & AddTicks(UserName) & "', [RecordDateTime] = '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "' WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
+                SQL = "UPDATE [dbo].[Isolates] SET [SampleID] = " & SampleID & ", [IsolateNumber] = " & IsolateNumber & ", [OrganismGroup] = '" & AddTicks(OrganismGroup) & "', [OrganismName] = '" & AddTicks(OrganismName) & "', [Qualifier] = '" & AddTicks(Qualifier) & "', [HealthLink] = '" & AddTicks(HealthLink) & "', [UserName] = '" & AddTicks(UserName) & "', [RecordDateTime] = '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "' WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
         End Select
 
         Save = ExecuteNonQuery(CommandType.Text, SQL)

@@ -248,14 +248,14 @@ Public Class IsolateBelriza
                 SQL = "INSERT INTO [dbo].[Isolates] ([SampleID], [IsolateNumber], [OrganismGroup], [OrganismName], [Qualifier], [Valid], [UserName], [Healthlink], [NonReportable], [RecordDateTime]) " &
                   " VALUES (" & Me.SampleID & ", " & Me.IsolateNumber & ", '" & AddTicks(Me.OrganismGroup) & "', '" &
                   AddTicks(OrganismName) & "', '" & AddTicks(Qualifier) & "', " & Valid & ", '" & AddTicks(UserName) &
-                  "', " & IIf(Healthlink, 1, 0) & ", " & NonReportable & ", '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "') "
+                  "', " & IIf(Healthlink, 1, 0) & ", " & NonReportable & ", '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "') "
             Case 1
                 SQL = "UPDATE [dbo].[Isolates] SET " & "[SampleID] = " & SampleID & ", " &
                     "[IsolateNumber] = " & IsolateNumber & ", " & "[OrganismGroup] = '" & AddTicks(OrganismGroup) &
                     "', " & "[OrganismName] = '" & AddTicks(OrganismName) & "', " & "[Qualifier] = '" & AddTicks(Qualifier) &
                     "', " & "[Valid] = " & Valid & ", " & "[UserName] = '" & AddTicks(UserName) & "', " &
                     "[Healthlink] = " & IIf(Healthlink, 1, 0) & ", " & "[NonReportable] = " & NonReportable & ", " &
-                    "[RecordDateTime] = '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "'" & " WHERE " &
+                    "[RecordDateTime] = '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "'" & " WHERE " &
                     "[SampleID] = " & SampleID & " AND " & "[IsolateNumber] = " & IsolateNumber
 
         End Select

@@ -170,14 +170,14 @@ Public Class Observation
 		Select Case SaveAction
             Case ESaveAction.ESaveActionAdd
                 ' The date is written as two-digit day, abbreviated month name, four-digit year
-                ' and 24-hour time. The month name follows the current culture. An unset
+                ' and 24-hour time. The month name is English whatever the culture. An unset
                 ' DateTimeOfRecord is DateTime.MinValue and is sent as year 0001, so set it before
                 ' saving.
                 sqlStatement = "INSERT INTO [dbo].[Observations] ([SampleID], [Discipline], [Comment], [UserName], [DateTimeOfRecord]) " & _
-                        " VALUES (" & SampleID & ", '" & AddTicks(Discipline) & "', '" & AddTicks(Comment) & "', '" & AddTicks(UserName) & "', '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss") & _
+                        " VALUES (" & SampleID & ", '" & AddTicks(Discipline) & "', '" & AddTicks(Comment) & "', '" & AddTicks(UserName) & "', '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                     "') "
             Case ESaveAction.ESaveActionUpdate
-                sqlStatement = "UPDATE [dbo].[Observations] SET [SampleID] = " & SampleID & ", [Discipline] = '" & AddTicks(Discipline) & "', [Comment] = '" & AddTicks(Comment) & "', [UserName] = '" & AddTicks(UserName) & "', [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss") & _
+                sqlStatement = "UPDATE [dbo].[Observations] SET [SampleID] = " & SampleID & ", [Discipline] = '" & AddTicks(Discipline) & "', [Comment] = '" & AddTicks(Comment) & "', [UserName] = '" & AddTicks(UserName) & "', [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                                 "' WHERE [SampleID] = " & SampleID & " AND [Discipline] = '" & AddTicks(Discipline) & "' "
         End Select
         Dim success As Boolean = ExecuteNonQuery(CommandType.Text, sqlStatement)

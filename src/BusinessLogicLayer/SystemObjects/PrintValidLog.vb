@@ -206,7 +206,7 @@ Public Class PrintValidLog
     ''' <summary>
     ''' Add inserts a new row. Update rewrites every column of the row matching the current SampleID
     ''' and Department, so Update cannot move a row to a different key. Dates are written as
-    ''' dd/MMM/yyyy HH:mm:ss text with month names from the current culture. A date never set is
+    ''' dd/MMM/yyyy HH:mm:ss text with English month names, whatever the culture. A date never set is
     ''' sent as 01/Jan/0001 00:00:00. SignOff is sent as quoted text rather than a number.
     ''' </summary>
     Public Function Save(ByVal SaveAction As ESaveAction) As Boolean
@@ -222,12 +222,12 @@ Public Class PrintValidLog
                     Printed & ", " & _
                     Valid & ", '" & _
                     AddTicks(PrintedBy) & "', '" & _
-                    PrintedDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "', '" & _
+                    PrintedDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & _
                     AddTicks(ValidatedBy) & "', '" & _
-                    ValidatedDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "', '" & _
+                    ValidatedDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & _
                     AddTicks(SignOff) & "', '" & _
                     AddTicks(SignOffBy) & "', '" & _
-                    SignOffDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & "') "
+                    SignOffDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "') "
             Case ESaveAction.ESaveActionUpdate
                 SQLStmt = "UPDATE [dbo].[PrintValidLog] " & _
                     "SET [SampleID] = " & SampleID & _
@@ -235,12 +235,12 @@ Public Class PrintValidLog
                     "', [Printed] = " & Printed & _
                     ", [Valid] = " & Valid & _
                     ", [PrintedBy] = '" & AddTicks(PrintedBy) & _
-                    "', [PrintedDateTime] = '" & PrintedDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & _
+                    "', [PrintedDateTime] = '" & PrintedDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                     "', [ValidatedBy] = '" & AddTicks(ValidatedBy) & _
-                    "', [ValidatedDateTime] = '" & ValidatedDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & _
+                    "', [ValidatedDateTime] = '" & ValidatedDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                     "', [SignOff] = '" & AddTicks(SignOff) & _
                     "', [SignOffBy] = '" & AddTicks(SignOffBy) & _
-                    "', [SignOffDateTime] = '" & SignOffDateTime.ToString("dd/MMM/yyyy HH:mm:ss") & _
+                    "', [SignOffDateTime] = '" & SignOffDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                     "' WHERE [SampleID] = " & SampleID & " AND [Department] = '" & AddTicks(Department) & "' "
         End Select
         ' The result of ExecuteNonQuery is converted to this method's Boolean return value.
