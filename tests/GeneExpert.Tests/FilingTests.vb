@@ -171,4 +171,21 @@ Public Class FilingTests
         Assert.Equal({"SARS-CoV-2 RNA detected|Detected"}, IsolatesOf(Offset + 20081))
         Assert.Equal("SARS-CoV-2 RNA detected.", CommentOf(Offset + 20081, "MicroCS"))
     End Sub
+
+    <Fact>
+    Public Sub IsolateBelrizaReadsTheIsolatesItSaved()
+        Send(ResultMessage("20101", "MRSA", "MRSA", "POSITIVE"))
+        Dim stored As New IsolateBelriza
+        Assert.True(stored.GetIsolateBelriza(Offset + 20101, "MRSA DNA detected"))
+        Assert.True(stored.GetIsolateBelriza(Offset + 20101, 1))
+        Assert.True(IsolateBelriza.IsolateBelrizaExists(Offset + 20101, 1))
+        Assert.Single(IsolateBelriza.GetIsolateBelrizaList().Cast(Of IsolateBelriza)(), Function(i) i.SampleID = Offset + 20101)
+    End Sub
+
+    <Fact>
+    Public Sub OrganismLookupsReadTheTableTheOrganismsAreIn()
+        CloseForm(OpenForm())
+        Assert.True(Organism.OrganismExists("COVP"))
+        Assert.Contains(Organism.GetOrganismList().Cast(Of Organism)(), Function(o) o.Code = "COVP")
+    End Sub
 End Class

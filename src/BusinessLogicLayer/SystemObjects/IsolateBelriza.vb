@@ -183,7 +183,7 @@ Public Class IsolateBelriza
     End Function
 
     Public Shared Function GetIsolateBelrizaList() As IsolateBelriza.IsolateBelrizaCollection
-        Dim SQL As String = "SELECT * FROM IsolateBelriza"
+        Dim SQL As String = "SELECT * FROM Isolates"
         Dim IsolateBelrizaReader As SqlDataReader
         IsolateBelrizaReader = ExecuteDataReader(CommandType.Text, SQL)
 
@@ -197,7 +197,7 @@ Public Class IsolateBelriza
     ''' leaves the properties unchanged when there is no row.
     ''' </summary>
     Public Function GetIsolateBelriza(SampleID As Double, IsolateNumber As Long) As Boolean
-        Dim SQL As String = " SELECT * FROM IsolateBelriza WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
+        Dim SQL As String = " SELECT * FROM Isolates WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
         Dim IsolateBelrizaReader As SqlDataReader = ExecuteDataReader(CommandType.Text, SQL)
 
         If IsolateBelrizaReader Is Nothing Then Return False
@@ -220,7 +220,7 @@ Public Class IsolateBelriza
     ''' ORDER BY which row comes first is not defined.
     ''' </summary>
     Public Function GetIsolateBelriza(SampleID As Double, OrganismName As String) As Boolean
-        Dim SQL As String = " SELECT * FROM IsolateBelriza WHERE [SampleID] = " & SampleID & " AND [OrganismName] = '" & Replace(OrganismName, "'", "''") & "'"
+        Dim SQL As String = " SELECT * FROM Isolates WHERE [SampleID] = " & SampleID & " AND [OrganismName] = '" & Replace(OrganismName, "'", "''") & "'"
         Dim IsolateBelrizaReader As SqlDataReader = ExecuteDataReader(CommandType.Text, SQL)
 
         If IsolateBelrizaReader Is Nothing Then Return False
@@ -273,7 +273,7 @@ Public Class IsolateBelriza
         iStep = 20
         Try
             iStep = 30
-            SQL = "SELECT * FROM IsolateBelriza WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
+            SQL = "SELECT * FROM Isolates WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
             iStep = 40
             Dim Reader As SqlDataReader = ExecuteDataReader(CommandType.Text, SQL)
             iStep = 50

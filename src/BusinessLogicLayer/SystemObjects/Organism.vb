@@ -151,7 +151,7 @@ Public Class Organism
         Dim OrganismCollection As OrganismCollection
         Dim OrganismReader As SqlDataReader
 
-        Dim SqlStatement As String = "SELECT * FROM Organism"
+        Dim SqlStatement As String = "SELECT * FROM Organisms"
 
         OrganismReader = ExecuteDataReader(CommandType.Text, SqlStatement)
 
@@ -226,7 +226,7 @@ Public Class Organism
         Dim dr As SqlDataReader
         Dim SqlStatement As String = ""
         Try
-            SqlStatement = "SELECT * FROM Organism WHERE [Code] = '" & AddTicks(Code) & "' "
+            SqlStatement = "SELECT * FROM Organisms WHERE [Code] = '" & AddTicks(Code) & "' "
             dr = ExecuteDataReader(CommandType.Text, SqlStatement)
             If IsDataReaderOK(dr) Then Return True Else Return False
 
