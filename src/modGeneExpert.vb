@@ -84,6 +84,7 @@ Module modGeneExpert
         Else
 
         End If
+        If Not AnalyserCodesDR Is Nothing Then AnalyserCodesDR.Close()
         Return HostCode
     End Function
 
@@ -119,6 +120,7 @@ Module modGeneExpert
                 '130:
             End If
         End If
+        If Not objTestCodesDR Is Nothing Then objTestCodesDR.Close()
         '140:
         Exit Function
     End Function
@@ -251,7 +253,7 @@ LocalError:
 10:
         Dim sql As String = ""
 20:
-        Dim dr As SqlClient.SqlDataReader
+        Dim dr As SqlClient.SqlDataReader = Nothing
 30:
         ItemExistsInTheList = False
 40:
@@ -284,6 +286,8 @@ LocalError:
 170:
             Call ErrorLog.LogError("basHealthLink", "ItemExistsInTheList", Err.Erl, Err.Description, sql)
 180:
+        Finally
+            If Not dr Is Nothing Then dr.Close()
         End Try
 190:
     End Function

@@ -1011,8 +1011,10 @@ Namespace SystemObjects
 				Dim FaecesReader As SqlDataReader = ExecuteDataReader(CommandType.Text, sSQL)
 				' The reader is opened only for this check. No row data is read from it.
 				If IsDataReaderOK(FaecesReader) Then
+					FaecesReader.Close()
 					Return True
 				Else
+					If Not FaecesReader Is Nothing Then FaecesReader.Close()
 					Return False
 				End If
 			Catch ex As Exception

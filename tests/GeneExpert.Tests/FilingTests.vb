@@ -188,4 +188,31 @@ Public Class FilingTests
         Assert.True(Organism.OrganismExists("COVP"))
         Assert.Contains(Organism.GetOrganismList().Cast(Of Organism)(), Function(o) o.Code = "COVP")
     End Sub
+
+    <Fact>
+    Public Sub LookupsCloseTheirReadersWhetherTheyFindARowOrNot()
+        Send(ResultMessage("20111", "SARS-CoV-2", "SARS-CoV-2", "POSITIVE"), ResultMessage("20111", "C.diff Screen", "TCD", "POSITIVE"))
+        Dim log As New PrintValidLog With {.SampleID = Offset + 20111, .Department = "M"}
+        Assert.True(log.Save(PrintValidLog.ESaveAction.ESaveActionAdd))
+        Dim before = OpenReaders()
+        For Each found In {True, False}
+            Dim sample = If(found, Offset + 20111, 1)
+            Dim code = If(found, "", "none")
+            Assert.Equal(found, Faeces.FaecesExists(sample))
+            Assert.Equal(found, Isolate.IsolateExists(sample, 1))
+            Assert.Equal(found, Isolate.IsolateExists(sample, "SARS-CoV-2 RNA detected"))
+            Assert.Equal(found, IsolateBelriza.IsolateBelrizaExists(sample, 1))
+            Assert.Equal(If(found, 2, 1), IsolateBelriza.GetMaxIsolateNumber(sample.ToString()))
+            Assert.Equal(found, Observation.ObservationExists(sample, "MicroCS"))
+            Assert.Equal(found, PrintValidLog.PrintValidLogExists(sample, "M"))
+            Assert.Equal(found, AnalyserTestCodeMapping.AnalyserTestCodeMappingExists("COV2POS" & code))
+            Assert.Equal(found, GetAnalyserCode("COVP" & code, "GeneExpert") <> "")
+            Assert.Equal(If(found, "COVP", "COV2POSnone"), GetNetAcquireCode("COV2POS" & code, "Micro"))
+            Assert.Equal(found, ItemExistsInTheList("MRSA" & code, "GeneXpertProfileMRSA"))
+            Assert.Equal(found, List.ListExists("MRSA" & code, "GeneXpertProfileMRSA"))
+            Assert.Equal(found, List.ListExistByName("INVALID" & code, "MicroResultsInvalid"))
+            Assert.Equal(found, Organism.OrganismExists("COVP" & code))
+        Next
+        Assert.Equal(before, OpenReaders())
+    End Sub
 End Class

@@ -2,6 +2,7 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports System.Windows.Forms
@@ -69,6 +70,13 @@ Friend Module Lab
         form.Dispose()
         Application.DoEvents()
     End Sub
+
+    ''' <summary>Readers still open on the shared connection (SqlClient's own count).</summary>
+    Public Function OpenReaders() As Integer
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim parser = GetType(SqlClient.SqlConnection).GetProperty("Parser", flags).GetValue(modINI.Connection)
+        Return CInt(parser.GetType().GetField("_nonTransactedOpenResultCount", flags).GetValue(parser))
+    End Function
 
     Public Function Pump(condition As Func(Of Boolean), Optional seconds As Double = 10) As Boolean
         Dim deadline = Date.Now.AddSeconds(seconds)

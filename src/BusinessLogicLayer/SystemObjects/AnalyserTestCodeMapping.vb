@@ -197,8 +197,10 @@ Namespace BusinessLogicLayer.SystemObjects
                 sqlQuery = "SELECT * FROM AnalyserTestCodeMapping WHERE [EquipmentAnalyserCode] = '" & AddTicks(EquipmentAnalyserCode) & "' "
                 Dim dbReader As SqlDataReader = ExecuteDataReader(CommandType.Text, sqlQuery)
                 If IsDataReaderOK(dbReader) Then
+                    dbReader.Close()
                     Return True
                 Else
+                    If Not dbReader Is Nothing Then dbReader.Close()
                     Return False
                 End If
 

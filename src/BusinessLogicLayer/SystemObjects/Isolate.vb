@@ -225,8 +225,10 @@ Public Class Isolate
             SQL = "SELECT * FROM Isolates WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber
             Dim Reader As SqlDataReader = ExecuteDataReader(CommandType.Text, SQL)
             If IsDataReaderOK(Reader) Then
+                Reader.Close()
                 Return True
             Else
+                If Not Reader Is Nothing Then Reader.Close()
                 Return False
             End If
         Catch ex As Exception
@@ -246,8 +248,10 @@ Public Class Isolate
             SQL = "SELECT * FROM Isolates WHERE [SampleID] = " & SampleID & " AND [OrganismName] = '" & Replace(OrganismName, "'", "''") & "'"
             Dim Reader As SqlDataReader = ExecuteDataReader(CommandType.Text, SQL)
             If IsDataReaderOK(Reader) Then
+                Reader.Close()
                 Return True
             Else
+                If Not Reader Is Nothing Then Reader.Close()
                 Return False
             End If
         Catch ex As Exception

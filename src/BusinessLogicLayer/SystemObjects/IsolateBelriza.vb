@@ -279,9 +279,11 @@ Public Class IsolateBelriza
             iStep = 50
             If IsDataReaderOK(Reader) Then
                 iStep = 60
+                Reader.Close()
                 Return True
             Else
                 iStep = 80
+                If Not Reader Is Nothing Then Reader.Close()
                 Return False
             End If
         Catch ex As Exception
@@ -312,6 +314,7 @@ Public Class IsolateBelriza
         iStep = 30
         ' Four slots, indexes 0 to 3, standing for isolate numbers 1 to 4.
         Dim Arr(3) As Integer
+        Dim Reader As SqlDataReader = Nothing
         iStep = 40
         Try
             iStep = 50
@@ -319,7 +322,7 @@ Public Class IsolateBelriza
             ' doubled.
             Dim SQL As String = "SELECT IsolateNumber FROM Isolates WHERE SampleID = '" & Replace(SampleID, "'", "''") & "' ORDER BY IsolateNumber"
             iStep = 60
-            Dim Reader As SqlDataReader = ExecuteDataReader(CommandType.Text, SQL)
+            Reader = ExecuteDataReader(CommandType.Text, SQL)
             iStep = 70
             If IsDataReaderOK(Reader) Then
                 iStep = 80
@@ -353,6 +356,8 @@ Public Class IsolateBelriza
             iStep = 210
             ' 0 is never a valid slot, so callers can tell a failure from a real isolate number.
             GetMaxIsolateNumber = 0
+        Finally
+            If Not Reader Is Nothing Then Reader.Close()
         End Try
     End Function
 

@@ -206,7 +206,9 @@ Public Class List
         Try
             SqlStatement = "SELECT * FROM Lists WHERE [Code] = '" & AddTicks(Code) & "' " & " AND [ListType] = '" & AddTicks(ListType) & "' "
             dr = ExecuteDataReader(CommandType.Text, SqlStatement)
-            If IsDataReaderOK(dr) Then Return True Else Return False
+            ListExists = IsDataReaderOK(dr)
+            If Not dr Is Nothing Then dr.Close()
+            Return ListExists
         Catch ex As Exception
             ErrorLog.LogError("List", "ListExists", Err.Erl, Err.Description, SqlStatement, "")
             Return False
@@ -221,7 +223,9 @@ Public Class List
 			' throws on ToUpper inside the Try, so it is logged and reported as False.
 			SqlStatement = "SELECT * FROM Lists WHERE UPPER([Text]) = '" & AddTicks(Name.ToUpper) & "' " & " AND [ListType] = '" & AddTicks(ListType) & "' "
 			dr = ExecuteDataReader(CommandType.Text, SqlStatement)
-			If IsDataReaderOK(dr) Then Return True Else Return False
+			ListExistByName = IsDataReaderOK(dr)
+			If Not dr Is Nothing Then dr.Close()
+			Return ListExistByName
 		Catch ex As Exception
 			ErrorLog.LogError("List", "ListExists", Err.Erl, Err.Description, SqlStatement, "")
 			Return False

@@ -194,7 +194,9 @@ Public Class Observation
         Try
             SqlStatement = "SELECT * FROM Observations WHERE [SampleID] = " & SampleID & " AND [Discipline] = '" & AddTicks(Discipline) & "' "
             dr = ExecuteDataReader(CommandType.Text, SqlStatement)
-            If IsDataReaderOK(dr) Then Return True Else Return False
+            ObservationExists = IsDataReaderOK(dr)
+            If Not dr Is Nothing Then dr.Close()
+            Return ObservationExists
         Catch ex As Exception
             ErrorLog.LogError("Observation", "ObservationExists", Err.Erl, Err.Description, SqlStatement, "")
             Return False

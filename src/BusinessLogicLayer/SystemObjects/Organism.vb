@@ -228,7 +228,9 @@ Public Class Organism
         Try
             SqlStatement = "SELECT * FROM Organisms WHERE [Code] = '" & AddTicks(Code) & "' "
             dr = ExecuteDataReader(CommandType.Text, SqlStatement)
-            If IsDataReaderOK(dr) Then Return True Else Return False
+            OrganismExists = IsDataReaderOK(dr)
+            If Not dr Is Nothing Then dr.Close()
+            Return OrganismExists
 
         Catch ex As Exception
             ErrorLog.LogError("Organism", "OrganismExists", Err.Erl, Err.Description, SqlStatement, "")

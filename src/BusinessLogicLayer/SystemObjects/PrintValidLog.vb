@@ -259,8 +259,10 @@ Public Class PrintValidLog
             SQLStmt = "SELECT * FROM PrintValidLog WHERE [SampleID] = " & SampleID & " AND [Department] = '" & AddTicks(Department) & "' "
             SDR = ExecuteDataReader(CommandType.Text, SQLStmt)
             If IsDataReaderOK(SDR) Then
+                SDR.Close()
                 Return True
             End If
+            If Not SDR Is Nothing Then SDR.Close()
             Return False
         Catch ex As Exception
             ErrorLog.LogError("PrintValidLog", "PrintValidLogExists", Erl, Err.Description, SQLStmt, "")
