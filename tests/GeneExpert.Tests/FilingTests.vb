@@ -149,17 +149,6 @@ Public Class FilingTests
     End Sub
 
     <Fact>
-    Public Sub GetMaxIsolateNumberGivesTheFirstFreeSlot()
-        CloseForm(OpenForm())
-        Assert.Equal(1, IsolateBelriza.GetMaxIsolateNumber("30001"))
-        For Each number In {1, 2, 4}
-            Dim isolate As New IsolateBelriza With {.SampleID = 30001, .IsolateNumber = number, .OrganismName = "Organism " & number, .RecordDateTime = Now}
-            Assert.True(isolate.Save(IsolateBelriza.ESaveAction.ESaveActionAdd))
-        Next
-        Assert.Equal(3, IsolateBelriza.GetMaxIsolateNumber("30001"))
-    End Sub
-
-    <Fact>
     Public Sub FilingUnderAnotherLanguageStoresTheIsolateAndComments()
         Dim culture = Thread.CurrentThread.CurrentCulture
         Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
@@ -170,6 +159,22 @@ Public Class FilingTests
         End Try
         Assert.Equal({"SARS-CoV-2 RNA detected|Detected"}, IsolatesOf(Offset + 20081))
         Assert.Equal("SARS-CoV-2 RNA detected.", CommentOf(Offset + 20081, "MicroCS"))
+    End Sub
+
+    <Fact>
+    Public Sub GetMaxIsolateNumberGivesTheFirstFreeSlotThenTheNumberAfterTheFour()
+        CloseForm(OpenForm())
+        Assert.Equal(1, IsolateBelriza.GetMaxIsolateNumber("30001"))
+        Dim add = Sub(number As Integer)
+                      Dim isolate As New IsolateBelriza With {.SampleID = 30001, .IsolateNumber = number, .OrganismName = "Organism " & number, .RecordDateTime = Now}
+                      Assert.True(isolate.Save(IsolateBelriza.ESaveAction.ESaveActionAdd))
+                  End Sub
+        For Each number In {1, 2, 4}
+            add(number)
+        Next
+        Assert.Equal(3, IsolateBelriza.GetMaxIsolateNumber("30001"))
+        add(3)
+        Assert.Equal(5, IsolateBelriza.GetMaxIsolateNumber("30001"))
     End Sub
 
     <Fact>

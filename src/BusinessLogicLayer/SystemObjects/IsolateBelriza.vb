@@ -298,7 +298,7 @@ Public Class IsolateBelriza
     ''' <summary>
     ''' Despite the name, returns the lowest free isolate slot from 1 to 4 for the sample. For
     ''' example, stored numbers 1, 2 and 4 fill Arr as {1, 2, 0, 4}, so 3 is returned. With no rows,
-    ''' 1 is returned.
+    ''' 1 is returned, and with all four taken, 5.
     ''' </summary>
     Public Shared Function GetMaxIsolateNumber(SampleID As String) As Integer
         '************************************************************************
@@ -309,8 +309,8 @@ Public Class IsolateBelriza
         '************************************************************************
         Dim iStep As Integer = 10
         iStep = 20
-        ' Stays 1 unless the loop below finds an empty slot.
-        Dim Ret As Integer = 1
+        ' Stays 5, the number after the four slots, unless the loop below finds an empty slot.
+        Dim Ret As Integer = 5
         iStep = 30
         ' Four slots, indexes 0 to 3, standing for isolate numbers 1 to 4.
         Dim Arr(3) As Integer
