@@ -17,7 +17,7 @@ Module modINI
     ''' <summary>
     ''' Reads Server, Database and Site from INI.xml in the application folder. It builds an OLE DB
     ''' string, used by trace and error logging, and a SqlClient string for the shared Connection.
-    ''' Any failure is swallowed, which leaves Connection unopened.
+    ''' Any failure is shown in a message box and leaves Connection unopened.
     ''' </summary>
     Public Sub GetINI()
 10:
@@ -25,6 +25,7 @@ Module modINI
         Dim strPath As String = My.Application.Info.DirectoryPath & "\" & strFN
 20:
         Dim objXMLreader = XmlReader.Create(strPath)
+        objXMLreader.Close()
 30:
         Try
 40:
@@ -59,6 +60,7 @@ Module modINI
             End With
         Catch
 140:
+            MessageBox.Show("GetINI " & Err.Description)
         End Try
     End Sub
 

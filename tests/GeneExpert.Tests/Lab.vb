@@ -19,7 +19,7 @@ Friend Module Lab
     Public Const ENQ As String = ChrW(5), ACK As String = ChrW(6), ETB As String = ChrW(23)
     Private _standIn As Process
 
-    Private Sub EnsureDatabase()
+    Public Sub EnsureDatabase()
         If _standIn IsNot Nothing Then Return
         Dim bin = AppDomain.CurrentDomain.BaseDirectory
         Dim root = bin
@@ -45,6 +45,7 @@ Friend Module Lab
 
     Public Function OpenForm() As frmMain
         EnsureDatabase()
+        modINI.Connection.Close()
         Dim form As New frmMain()
         form.Show()
         Application.DoEvents()

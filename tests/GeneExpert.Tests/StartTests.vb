@@ -1,3 +1,6 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class StartTests
@@ -10,5 +13,32 @@ Public Class StartTests
         Finally
             CloseForm(form)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AStartThatCannotOpenTheDatabaseSaysSo()
+        EnsureDatabase()
+        Dim ini = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "INI.xml")
+        Dim settings = File.ReadAllText(ini)
+        Dim told = False
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) TypeOf f IsNot frmMain).ToList()
+                                       told = True
+                                       dialog.DialogResult = DialogResult.OK
+                                   Next
+                               End Sub
+        File.WriteAllText(ini, Regex.Replace(settings, ",\d+<", ",1<"))
+        timer.Start()
+        Dim form As frmMain = Nothing
+        Try
+            form = OpenForm()
+        Finally
+            timer.Stop()
+            File.WriteAllText(ini, settings)
+            If form IsNot Nothing Then CloseForm(form)
+        End Try
+        Assert.True(told)
+        Assert.Equal(ConnectionState.Closed, modINI.Connection.State)
     End Sub
 End Class
