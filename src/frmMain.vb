@@ -19,10 +19,10 @@ Partial Friend Class frmMain
     Private WithEvents Button1 As Button
     Dim ClientConnected As Boolean
     ''' <summary>
-    ''' RQ is assigned only when RxGeneExpertRequests reads a Q record.
+    ''' RQ starts empty and is replaced when RxGeneExpertRequests reads a Q record.
     ''' </summary>
     Dim R As ResultRecord
-    Dim RQ As ResultRecord
+    Dim RQ As New ResultRecord
     ''' <summary>
     ''' Replaced with a new empty collection after each L record.
     ''' </summary>
