@@ -95,11 +95,12 @@ Friend Module Lab
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value)).ToList()
     End Function
 
-    ''' <summary>Closes the next dialog (message box or input box) after typing answer into it.</summary>
-    Public Sub AnswerNextDialog(form As frmMain, answer As String, ok As Boolean)
+    ''' <summary>Closes the next dialog (message box or input box) over the main form after typing
+    ''' answer into it. The returned timer stops once it has answered.</summary>
+    Public Function AnswerNextDialog(answer As String, ok As Boolean) As System.Windows.Forms.Timer
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
-                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot form)
+                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) TypeOf f IsNot frmMain)
                                    If dialog Is Nothing Then Return
                                    timer.Stop()
                                    For Each box In dialog.Controls.OfType(Of TextBox)()
@@ -108,7 +109,8 @@ Friend Module Lab
                                    dialog.DialogResult = If(ok, DialogResult.OK, DialogResult.Cancel)
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     Public Function Frame(number As Integer, text As String, last As Boolean) As String
         Dim body = number.ToString() & text & If(last, ETX, ETB)

@@ -142,7 +142,7 @@ Public Class LinkTests
             System.Windows.Forms.Application.DoEvents()
             Assert.False(form.IsDisposed)
             Assert.True(form.Visible)
-            AnswerNextDialog(form, "wrong", True)
+            AnswerNextDialog("wrong", True)
             form.mnuExit.PerformClick()
             Assert.True(form.Visible)
         Finally

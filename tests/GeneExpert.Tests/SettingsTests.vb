@@ -41,7 +41,7 @@ Public Class SettingsTests
             form.txtGeneExpertRemoteIPAddress.Text = "localhost"
             form.txtGeneExpertRemotePort.Text = "15012"
             form.txtAllowConnection.Text = "127.0.0.2"
-            AnswerNextDialog(form, "", True)
+            AnswerNextDialog("", True)
             form.TyuToolStripMenuItem.PerformClick()
             CloseForm(form)
             form = OpenForm()

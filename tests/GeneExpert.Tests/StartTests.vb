@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text.RegularExpressions
-Imports System.Windows.Forms
 Imports Xunit
 
 Public Class StartTests
@@ -20,21 +19,15 @@ Public Class StartTests
         EnsureDatabase()
         Dim ini = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "INI.xml")
         Dim settings = File.ReadAllText(ini)
-        Dim told = False
-        Dim timer As New Timer With {.Interval = 200}
-        AddHandler timer.Tick, Sub()
-                                   For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) TypeOf f IsNot frmMain).ToList()
-                                       told = True
-                                       dialog.DialogResult = DialogResult.OK
-                                   Next
-                               End Sub
         File.WriteAllText(ini, Regex.Replace(settings, ",\d+<", ",1<"))
-        timer.Start()
+        Dim answer = AnswerNextDialog("", True)
+        Dim told = False
         Dim form As frmMain = Nothing
         Try
             form = OpenForm()
         Finally
-            timer.Stop()
+            told = Not answer.Enabled
+            answer.Stop()
             File.WriteAllText(ini, settings)
             If form IsNot Nothing Then CloseForm(form)
         End Try
