@@ -1,5 +1,3 @@
-Imports System.Globalization
-Imports System.Threading
 Imports GeneExpert.BusinessLogicLayer.SystemObjects
 Imports Xunit
 
@@ -150,13 +148,7 @@ Public Class FilingTests
 
     <Fact>
     Public Sub FilingUnderAnotherLanguageStoresTheIsolateAndComments()
-        Dim culture = Thread.CurrentThread.CurrentCulture
-        Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
-        Try
-            Send(ResultMessage("20081", "SARS-CoV-2", "SARS-CoV-2", "POSITIVE"))
-        Finally
-            Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        InCulture("de-DE", Sub() Send(ResultMessage("20081", "SARS-CoV-2", "SARS-CoV-2", "POSITIVE")))
         Assert.Equal({"SARS-CoV-2 RNA detected|Detected"}, IsolatesOf(Offset + 20081))
         Assert.Equal("SARS-CoV-2 RNA detected.", CommentOf(Offset + 20081, "MicroCS"))
     End Sub

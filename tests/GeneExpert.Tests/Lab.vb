@@ -79,6 +79,17 @@ Friend Module Lab
         Return CInt(parser.GetType().GetField("_nonTransactedOpenResultCount", flags).GetValue(parser))
     End Function
 
+    ''' <summary>Runs body with the thread's culture set to name, then puts the culture back.</summary>
+    Public Sub InCulture(name As String, body As Action)
+        Dim culture = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+        Try
+            body()
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     Public Function Pump(condition As Func(Of Boolean), Optional seconds As Double = 10) As Boolean
         Dim deadline = Date.Now.AddSeconds(seconds)
         Do

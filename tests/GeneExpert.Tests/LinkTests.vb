@@ -1,7 +1,5 @@
-Imports System.Globalization
 Imports System.Net
 Imports System.Net.Sockets
-Imports System.Threading
 Imports System.Threading.Tasks
 Imports Xunit
 
@@ -123,15 +121,9 @@ Public Class LinkTests
 
     <Fact>
     Public Sub AResultRecordsRunTimeIsReadDayFirstWhateverTheCulture()
-        Dim culture = Thread.CurrentThread.CurrentCulture
-        Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
-        Try
-            Dim record As New ResultRecord
-            record.Parse("R|1|MRSA|||POSITIVE|||||||201910071231|||^A")
-            Assert.Equal("07/Oct/2019 12:31:00", record.RunDateTime)
-        Finally
-            Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        Dim record As New ResultRecord
+        InCulture("en-US", Sub() record.Parse("R|1|MRSA|||POSITIVE|||||||201910071231|||^A"))
+        Assert.Equal("07/Oct/2019 12:31:00", record.RunDateTime)
     End Sub
 
     <Fact>
