@@ -36,7 +36,7 @@ Partial Class frmMain
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.MainMenu1 = New System.Windows.Forms.MenuStrip()
         Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem()
-        Me.TyuToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuSaveSettings = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuNull = New System.Windows.Forms.ToolStripSeparator()
         Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem()
         Me.tmrInterface = New System.Windows.Forms.Timer(Me.components)
@@ -92,16 +92,16 @@ Partial Class frmMain
         '
         'mnuFile
         '
-        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.TyuToolStripMenuItem, Me.mnuNull, Me.mnuExit})
+        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuSaveSettings, Me.mnuNull, Me.mnuExit})
         Me.mnuFile.Name = "mnuFile"
         Me.mnuFile.Size = New System.Drawing.Size(37, 20)
         Me.mnuFile.Text = "&File"
         '
-        'TyuToolStripMenuItem
+        'mnuSaveSettings
         '
-        Me.TyuToolStripMenuItem.Name = "TyuToolStripMenuItem"
-        Me.TyuToolStripMenuItem.Size = New System.Drawing.Size(143, 22)
-        Me.TyuToolStripMenuItem.Text = "Save Settings"
+        Me.mnuSaveSettings.Name = "mnuSaveSettings"
+        Me.mnuSaveSettings.Size = New System.Drawing.Size(143, 22)
+        Me.mnuSaveSettings.Text = "Save Settings"
         '
         'mnuNull
         '
@@ -518,7 +518,7 @@ Partial Class frmMain
     Public WithEvents Label9 As System.Windows.Forms.Label
     Public WithEvents Label4 As System.Windows.Forms.Label
     Public WithEvents lblTimeOut As System.Windows.Forms.Label
-    Friend WithEvents TyuToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSaveSettings As System.Windows.Forms.ToolStripMenuItem
     Private WithEvents NotifyIcon1 As System.Windows.Forms.NotifyIcon
     Friend WithEvents chkHB As System.Windows.Forms.CheckBox
     Public WithEvents Label6 As System.Windows.Forms.Label

@@ -1166,7 +1166,7 @@ Partial Friend Class frmMain
     ''' Closes the interface only after a matching password. The server, client and tray icon are
     ''' disposed before End stops the process.
     ''' </summary>
-    Private Sub mnuExit_Click_1(sender As Object, e As EventArgs) Handles mnuExit.Click
+    Private Sub mnuExit_Click(sender As Object, e As EventArgs) Handles mnuExit.Click
 
         Dim strResponse As String = ""
 
@@ -1244,7 +1244,7 @@ Partial Friend Class frmMain
     ''' Saves the connection settings. The server and client are built only in frmMain_Load, so
     ''' changes take effect after a restart.
     ''' </summary>
-    Private Sub TyuToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TyuToolStripMenuItem.Click
+    Private Sub mnuSaveSettings_Click(sender As Object, e As EventArgs) Handles mnuSaveSettings.Click
 10:     Try
 20:         OptionSettings.SaveOptionSetting("GeneExpertLocalIPAddressB", Me.txtGeneExpertLocalIPAddress.Text, "")
 30:         OptionSettings.SaveOptionSetting("GeneExpertLocalPortB", Me.txtGeneExpertLocalPort.Text, "")
@@ -1254,7 +1254,7 @@ Partial Friend Class frmMain
 70:         MsgBox("Please restart application for new changes to take effect.", vbInformation)
 80:
         Catch ex As Exception
-90:         ErrorLog.LogError("frmMain", "TyuToolStripMenuItem_Click", Err.Erl, Err.Description, "", "")
+90:         ErrorLog.LogError("frmMain", "mnuSaveSettings_Click", Err.Erl, Err.Description, "", "")
 100:
         End Try
     End Sub

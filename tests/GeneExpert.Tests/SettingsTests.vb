@@ -42,7 +42,7 @@ Public Class SettingsTests
             form.txtGeneExpertRemotePort.Text = "15012"
             form.txtAllowConnection.Text = "127.0.0.2"
             AnswerNextDialog("", True)
-            form.TyuToolStripMenuItem.PerformClick()
+            form.mnuSaveSettings.PerformClick()
             CloseForm(form)
             form = OpenForm()
             Assert.Equal("", form.txtGeneExpertLocalIPAddress.Text)
