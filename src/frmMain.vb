@@ -202,13 +202,13 @@ Partial Friend Class frmMain
         Dim MessageDateTime As String = Format(Now(), "dd/MMM/yy HH:mm:ss")
         Try
             Select Case Message
-                Case Chr(5) ' ENQ
+                Case ENQ
                     Message = "ENQ"
-                Case Chr(6) 'ACK
+                Case ACK
                     Message = "ACK"
-                Case Chr(21) 'NAK
+                Case NAK
                     Message = "NAK"
-                Case Chr(4) 'EOT
+                Case EOT
                     Message = "EOT"
             End Select
             Select Case Direction
@@ -243,12 +243,12 @@ Partial Friend Class frmMain
 10:     Try
 20:
 30:
-40:         If message <> Chr(5) And message <> Chr(4) And message <> Chr(6) Then
+40:         If message <> ENQ And message <> EOT And message <> ACK Then
                 Dim lngCheckSum As Long
                 Dim strCheckSum As String
-50:             lngCheckSum = CalcCheckSum(message & vbCr & Chr(3))
+50:             lngCheckSum = CalcCheckSum(message & vbCr & ETX)
 60:             strCheckSum = Strings.Right("00" & Hex(lngCheckSum), 2)
-70:             message = Chr(2) & message & vbCr & Chr(3) & strCheckSum & vbCrLf
+70:             message = STX & message & vbCr & ETX & strCheckSum & vbCrLf
 80:
             End If
 90:         Dim hostInfo As HostInfo = Me.hostsComboBox.SelectedItem
@@ -288,13 +288,13 @@ Partial Friend Class frmMain
     Public Function SendMessageToServer(ByVal message As String, Optional ByVal waitforack As Boolean = True) As Boolean
 10:     Try
 20:
-30:         If message <> Chr(5) And message <> Chr(4) And message <> Chr(6) Then
+30:         If message <> ENQ And message <> EOT And message <> ACK Then
                 Dim lngCheckSum As Long
                 Dim strCheckSum As String
 
-40:             lngCheckSum = CalcCheckSum(message & vbCr & Chr(3))
+40:             lngCheckSum = CalcCheckSum(message & vbCr & ETX)
 50:             strCheckSum = Strings.Right("00" & Hex(lngCheckSum), 2)
-60:             message = Chr(2) & message & vbCr & Chr(3) & strCheckSum & vbCrLf
+60:             message = STX & message & vbCr & ETX & strCheckSum & vbCrLf
 70:
             End If
 80:         If client.SendSocketMessage(message) Then
@@ -343,19 +343,19 @@ Partial Friend Class frmMain
             ' the cases below.
             Select Case trimmed
                 ' Releases any SendMessageToClient or SendMessageToServer loop waiting for an ACK.
-                Case Chr(6) ' Received ACK
+                Case ACK ' Received ACK
 120:                LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
 130:                ReceivedACK = True
 140:
                 ' ENQ, or EOT and ENQ arriving together in one chunk, opens a new transmission. It
                 ' is acknowledged and any partly collected message is dropped.
-                Case Chr(5), Chr(4) & Chr(5) ' Received New Message
+                Case ENQ, EOT & ENQ ' Received New Message
 150:                LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
 160:                If (MessageReceivedFrom = "CLIENT") Then
-170:                    SendMessageToClient(Chr(6), False)
+170:                    SendMessageToClient(ACK, False)
 180:
                     Else
-190:                    SendMessageToServer(Chr(6), False)
+190:                    SendMessageToServer(ACK, False)
 200:
                     End If
 210:                LogTrace("(" & MessageReceivedFrom & ")S: ACK", "")
@@ -364,7 +364,7 @@ Partial Friend Class frmMain
                     FullMessageRaw = ""
 230:
                 ' EOT ends the transmission. Buffers are cleared and no ACK is sent.
-                Case Chr(4)
+                Case EOT
 240:                LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
 250:                FullMessage = ""
                     FullMessageRaw = ""
@@ -377,22 +377,22 @@ Partial Friend Class frmMain
                 ' ETB or ETX (checksum and CRLF) is discarded. Every such frame is acknowledged,
                 ' including one with neither ETB nor ETX.
                 Case Else ' Anything else GET THE MESSAGE
-270:                If m.StartsWith(Chr(2)) Then
+270:                If m.StartsWith(STX) Then
 280:                    m = m.Substring(2)
 290:
                     Else
 300:                    m = m.Substring(1)
 310:
                     End If
-320:                If m.Contains(Chr(23)) Then
-330:                    m = m.Substring(0, m.IndexOf(CStr(Chr(23))))
+320:                If m.Contains(ETB) Then
+330:                    m = m.Substring(0, m.IndexOf(ETB))
 340:                    FullMessage = FullMessage & m
 350:
-                    ElseIf m.Contains(Chr(3)) Then
-360:                    m = m.Substring(0, m.IndexOf(CStr(Chr(3))))
+                    ElseIf m.Contains(ETX) Then
+360:                    m = m.Substring(0, m.IndexOf(ETX))
 370:                    m = FullMessage & m
 380:                    LogTrace(FullMessageRaw, "")
-390:                    RecordArray = m.Split(Chr(13))
+390:                    RecordArray = m.Split(vbCr)
 400:                    For Each Record As String In RecordArray
 410:                        Record = Record.Trim
 420:                        LogTrace(Record, "")
@@ -452,10 +452,10 @@ Partial Friend Class frmMain
 710:
                     End If
 720:                If MessageReceivedFrom = "CLIENT" Then
-730:                    SendMessageToClient(Chr(6), False)
+730:                    SendMessageToClient(ACK, False)
 740:
                     Else
-750:                    SendMessageToServer(Chr(6), False)
+750:                    SendMessageToServer(ACK, False)
 760:
                     End If
 770:                LogTrace("(" & MessageReceivedFrom & ")S: ACK", "")
@@ -1089,18 +1089,18 @@ Partial Friend Class frmMain
             Loop
 70:         Dim trimmed As String = m.TrimEnd
             Select Case trimmed
-                Case Chr(6) ' Received ACK
+                Case ACK ' Received ACK
 80:                 LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
 90:                 ReceivedACK = True
 100:
                 ' Only a bare ENQ is matched here, not EOT and ENQ together.
-                Case Chr(5) ' Received New Message
+                Case ENQ ' Received New Message
 110:                LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
-120:                SendMessageToServer(Chr(6), False)
+120:                SendMessageToServer(ACK, False)
 130:                LogTrace("(" & MessageReceivedFrom & ")S: ACK", "")
 140:
                 ' The static query flag is cleared only once the parsed query holds a sample ID.
-                Case Chr(4)
+                Case EOT
 150:                LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
 160:                If blnQueryExpected Then
 170:                    If RQ.SampleID <> "" Then
@@ -1116,7 +1116,7 @@ Partial Friend Class frmMain
                 ' character, after the frame number: STX & "1H|..." becomes "1H|...", which is
                 ' type "H".
                 Case Else ' Anything else GET THE MESSAGE
-230:                If Mid$(m, 1, 1) <> Chr(2) Then
+230:                If Mid$(m, 1, 1) <> STX Then
 240:                    LogTrace("(" & MessageReceivedFrom & ")R: ", "No STX received")
 250:
                     Else
@@ -1125,7 +1125,7 @@ Partial Friend Class frmMain
 280:                    Select Case Mid$(m, 2, 1)
                             Case Is = "H"
 290:                            LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
-300:                            SendMessageToServer(Chr(6), False)
+300:                            SendMessageToServer(ACK, False)
 310:                            LogTrace("(" & MessageReceivedFrom & ")S: ACK", "")
 320:
                             ' RQ is replaced for each query record and read again by the L and EOT
@@ -1135,12 +1135,12 @@ Partial Friend Class frmMain
 340:                            RQ.Parse(m)
 350:                            blnQueryExpected = True
 360:                            LogTrace("(" & MessageReceivedFrom & ")R: " & m, RQ.SampleID)
-370:                            SendMessageToServer(Chr(6), False)
+370:                            SendMessageToServer(ACK, False)
 380:                            LogTrace("(" & MessageReceivedFrom & ")S: ACK", RQ.SampleID)
 390:
                             Case Is = "L"
 400:                            LogTrace("(" & MessageReceivedFrom & ")R: " & m, RQ.SampleID)
-410:                            SendMessageToServer(Chr(6), False)
+410:                            SendMessageToServer(ACK, False)
 420:                            LogTrace("(" & MessageReceivedFrom & ")S: ACK", RQ.SampleID)
 430:
                         End Select
