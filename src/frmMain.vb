@@ -463,7 +463,7 @@ Partial Friend Class frmMain
             End Select
 790:
         Catch ex As Exception
-800:        '' repaired for first trouble report
+800:
 810:
 820:        Dim lngErrNo As Integer = Erl()
 830:        Dim strError As String = ex.Message
@@ -1150,7 +1150,7 @@ Partial Friend Class frmMain
             End Select
 460:
         Catch ex As Exception
-470:        '' repaired for first trouble report
+470:
 480:
 490:        Dim lngErrNo As Integer = Erl()
 500:        Dim strError As String = ex.Message
