@@ -140,8 +140,7 @@ Partial Friend Class frmMain
     Private Sub client_ConnectionAccepted(sender As Object, e As ConnectionEventArgs) Handles client.ConnectionAccepted
 10:     Try
 20:         Dim hostInfo = e.Host
-            Dim strClientInfo As String = hostInfo.ToString
-30:         Me.UpdateInfo("Connection accepted to " & strClientInfo, "!", "Information")
+30:         Me.UpdateInfo("Connection accepted to " & hostInfo.ToString, "!", "Information")
 40:         ClientConnected = True
 50:         Me.lblTalkerStatus.Image = My.Resources.connected_48
 60:
@@ -270,9 +269,8 @@ Partial Friend Class frmMain
                 End If
             Else
 270:            UpdateInfo("Error sending message to client", "!")
-280:            Dim blnSuccessSendingMessage As Boolean = False
 290:
-300:            Return blnSuccessSendingMessage
+300:            Return False
             End If
         Catch ex As Exception
 320:        ErrorLog.LogError("frmMain", "SendMessageToClient", Err.Erl, Err.Description, "", "")
@@ -330,7 +328,6 @@ Partial Friend Class frmMain
         Dim dtmStartingTime As Long
 20:     dtmStartingTime = Now().Ticks
 30:     Dim RecordArray As String() = Nothing
-40:     Dim strRecord As String = ""
 50:     Dim RecordCollection As New Microsoft.VisualBasic.Collection
 60:     Dim SampleID As String = ""
 70:     Dim ProfileName As String = ""
@@ -338,10 +335,9 @@ Partial Friend Class frmMain
 90:         Do Until Now().Ticks >= (dtmStartingTime + (lngMicroTimeOut * 50))
             Loop
 100:        FullMessageRaw = FullMessageRaw & m.TrimEnd
-110:        Dim trimmed As String = m.TrimEnd
             ' Compared after TrimEnd, so a lone control character followed by CR/LF still matches
             ' the cases below.
-            Select Case trimmed
+110:        Select Case m.TrimEnd
                 ' Releases any SendMessageToClient or SendMessageToServer loop waiting for an ACK.
                 Case ACK ' Received ACK
 120:                LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
@@ -476,13 +472,11 @@ Partial Friend Class frmMain
 10:     Try
 20:         Dim c As New BusinessLogicLayer.SystemObjects.AnalyserTestCodeMapping
 30:         Dim strTestCode As String = ""
-40:         Dim FullMSampleID As String = ""
-50:         Dim dblSampleID As Double = SampleID + CDbl(OptionSettings.GetOptionSetting("MICROOFFSET", "200000000000", ""))
             ' The sample ID with MICROOFFSET added, used for comments and the faeces row. "12345"
             ' with the default offset becomes 200000012345. A non-numeric SampleID throws here, so
             ' nothing is stored. AddIsolate is passed the unoffset ID: AddIsolateBelriza adds the
             ' offset itself, and AddIsolateCalrito uses the ID as is.
-            Dim FSampleID As String = dblSampleID.ToString
+50:         Dim FSampleID As String = (SampleID + CDbl(OptionSettings.GetOptionSetting("MICROOFFSET", "200000000000", ""))).ToString
 60:         Dim oList As New BusinessLogicLayer.SystemObjects.List
 70:         Dim blnValue As Boolean = False
 80:         For Each Result As ResultRecord In ResultCollection
@@ -493,8 +487,7 @@ Partial Friend Class frmMain
 120:
             Next
 130:        If blnValue Then
-140:            Dim f = ProfileName.ToUpper()
-                Select Case f
+140:            Select Case ProfileName.ToUpper()
                     Case Is = "SARS-COV-2"
 150:                    AddComment(FSampleID, OptionSettings.GetOptionSetting("SARSCV2FailedMicroCSComment", "", ""), "MicroCS", Now.ToString)
 160:
@@ -998,8 +991,7 @@ Partial Friend Class frmMain
 10:     Try
 20:         Dim oOrganism As New BusinessLogicLayer.SystemObjects.Organism
 30:         Dim strSQL As String = ""
-40:         Dim SampleIDLonged As Double = SampleID + CDbl(OptionSettings.GetOptionSetting("MICROOFFSET", "200000000000", ""))
-            Dim FullMSampleID = SampleIDLonged.ToString
+40:         Dim FullMSampleID As String = (SampleID + CDbl(OptionSettings.GetOptionSetting("MICROOFFSET", "200000000000", ""))).ToString
 50:         If oOrganism.GetOrganism(OrgCode) Then
 60:             strSQL = "DELETE FROM Isolates WHERE SampleID = " & FullMSampleID & " AND OrganismName = '" & Replace(oOrganism.Name, "'", "''") & "'"
 70:             ExecuteNonQuery(CommandType.Text, strSQL)
@@ -1082,13 +1074,10 @@ Partial Friend Class frmMain
 10:     Dim lngMicroTimeOut As Long = 10000
         Dim dtmStartingTime As Long
 20:     dtmStartingTime = Now().Ticks
-30:     Dim ArrayIndex As Integer = 0
-40:     Dim Record As String = ""
 50:     Try
 60:         Do Until Now().Ticks >= (dtmStartingTime + (lngMicroTimeOut * 50))
             Loop
-70:         Dim trimmed As String = m.TrimEnd
-            Select Case trimmed
+70:         Select Case m.TrimEnd
                 Case ACK ' Received ACK
 80:                 LogTrace("(" & MessageReceivedFrom & ")R: " & m, "")
 90:                 ReceivedACK = True
