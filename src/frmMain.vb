@@ -470,7 +470,7 @@ Partial Friend Class frmMain
     End Sub
     Private Sub ParseGeneExpert(ByVal SampleID As String, ByVal ProfileName As String, ByVal ResultCollection As Microsoft.VisualBasic.Collection)
 10:     Try
-20:         Dim c As New BusinessLogicLayer.SystemObjects.AnalyserTestCodeMapping
+20:         Dim oCodeMapping As New BusinessLogicLayer.SystemObjects.AnalyserTestCodeMapping
 30:         Dim strTestCode As String = ""
             ' The sample ID with MICROOFFSET added, used for comments and the faeces row. "12345"
             ' with the default offset becomes 200000012345. A non-numeric SampleID throws here, so
@@ -478,15 +478,15 @@ Partial Friend Class frmMain
             ' offset itself, and AddIsolateCalrito uses the ID as is.
 50:         Dim FSampleID As String = (SampleID + CDbl(OptionSettings.GetOptionSetting("MICROOFFSET", "200000000000", ""))).ToString
 60:         Dim oList As New BusinessLogicLayer.SystemObjects.List
-70:         Dim blnValue As Boolean = False
+70:         Dim blnInvalidResult As Boolean = False
 80:         For Each Result As ResultRecord In ResultCollection
 90:             If BusinessLogicLayer.SystemObjects.List.ListExistByName(Result.Result, "MicroResultsInvalid") Then
-100:                blnValue = True
+100:                blnInvalidResult = True
 110:
                 End If
 120:
             Next
-130:        If blnValue Then
+130:        If blnInvalidResult Then
 140:            Select Case ProfileName.ToUpper()
                     Case Is = "SARS-COV-2"
 150:                    AddComment(FSampleID, OptionSettings.GetOptionSetting("SARSCV2FailedMicroCSComment", "", ""), "MicroCS", Now.ToString)
@@ -505,10 +505,10 @@ Partial Friend Class frmMain
 250:
                 Next
 260:            If blnMRSA Then
-270:                If c.GetAnalyserTestCodeMapping("MRSAND") Then strTestCode = c.NetAcquireTestCode
+270:                If oCodeMapping.GetAnalyserTestCodeMapping("MRSAND") Then strTestCode = oCodeMapping.NetAcquireTestCode
 280:
                 Else
-290:                If c.GetAnalyserTestCodeMapping("NMR1") Then strTestCode = c.NetAcquireTestCode
+290:                If oCodeMapping.GetAnalyserTestCodeMapping("NMR1") Then strTestCode = oCodeMapping.NetAcquireTestCode
 300:
                 End If
 310:            If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
@@ -529,7 +529,7 @@ Partial Friend Class frmMain
                 Next
 430:            If blnSarsCoV2 Then
 440:                If blnSarsCoV2Ind Then
-450:                    If c.GetAnalyserTestCodeMapping("COV2IND") Then strTestCode = c.NetAcquireTestCode
+450:                    If oCodeMapping.GetAnalyserTestCodeMapping("COV2IND") Then strTestCode = oCodeMapping.NetAcquireTestCode
 460:                    If strTestCode <> "" Then
 470:                        AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSCV2IndQualifier", "", ""))
 480:                        AddComment(FSampleID, OptionSettings.GetOptionSetting("SARSCV2IndMicroCSComment", "", ""), "MicroCS", Now.ToString)
@@ -538,7 +538,7 @@ Partial Friend Class frmMain
                         End If
 510:
                     Else
-520:                    If c.GetAnalyserTestCodeMapping("COV2POS") Then strTestCode = c.NetAcquireTestCode
+520:                    If oCodeMapping.GetAnalyserTestCodeMapping("COV2POS") Then strTestCode = oCodeMapping.NetAcquireTestCode
 530:                    If strTestCode <> "" Then
 540:                        AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSCV2PosQualifier", "", ""))
 550:                        AddComment(FSampleID, OptionSettings.GetOptionSetting("SARSCV2PosMicroCSComment", "", ""), "MicroCS", Now.ToString)
@@ -549,7 +549,7 @@ Partial Friend Class frmMain
                     End If
 590:
                 Else
-600:                If c.GetAnalyserTestCodeMapping("COV2NEG") Then strTestCode = c.NetAcquireTestCode
+600:                If oCodeMapping.GetAnalyserTestCodeMapping("COV2NEG") Then strTestCode = oCodeMapping.NetAcquireTestCode
 610:                If strTestCode <> "" Then
 620:                    AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSCV2NegQualifier", "", ""))
 630:                    AddComment(FSampleID, OptionSettings.GetOptionSetting("SARSCV2NegMicroCSComment", "", ""), "MicroCS", Now.ToString)
@@ -582,14 +582,14 @@ Partial Friend Class frmMain
 
 830:            If blnSarsCoV2 Then
 840:                If blnSarsCoV2Ind Then
-850:                    If c.GetAnalyserTestCodeMapping("COV2IND") Then strTestCode = c.NetAcquireTestCode
+850:                    If oCodeMapping.GetAnalyserTestCodeMapping("COV2IND") Then strTestCode = oCodeMapping.NetAcquireTestCode
 860:                    If strTestCode <> "" Then
 870:                        AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSIndQualifier", "", ""))
 880:
                         End If
 890:
                     Else
-900:                    If c.GetAnalyserTestCodeMapping("COV2POS") Then strTestCode = c.NetAcquireTestCode
+900:                    If oCodeMapping.GetAnalyserTestCodeMapping("COV2POS") Then strTestCode = oCodeMapping.NetAcquireTestCode
 910:                    If strTestCode <> "" Then
 920:                        AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSPosQualifier", "", ""))
 930:
@@ -598,7 +598,7 @@ Partial Friend Class frmMain
                     End If
 950:
                 Else
-960:                If c.GetAnalyserTestCodeMapping("COV2NEG") Then strTestCode = c.NetAcquireTestCode
+960:                If oCodeMapping.GetAnalyserTestCodeMapping("COV2NEG") Then strTestCode = oCodeMapping.NetAcquireTestCode
 970:                If strTestCode <> "" Then
 980:                    AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 990:
@@ -623,12 +623,12 @@ Partial Friend Class frmMain
 1110:
                 Next
 1120:           If blnFLUA = False And blnFLUB = False And blnRSV = False Then
-1130:               If c.GetAnalyserTestCodeMapping("IABN") Then strTestCode = c.NetAcquireTestCode
+1130:               If oCodeMapping.GetAnalyserTestCodeMapping("IABN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1140:               If strTestCode = "" Then
-1150:                   If c.GetAnalyserTestCodeMapping("IAN") Then strTestCode = c.NetAcquireTestCode
+1150:                   If oCodeMapping.GetAnalyserTestCodeMapping("IAN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1160:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 1170:                   strTestCode = ""
-1180:                   If c.GetAnalyserTestCodeMapping("IBN") Then strTestCode = c.NetAcquireTestCode
+1180:                   If oCodeMapping.GetAnalyserTestCodeMapping("IBN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1190:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 1200:
                     Else
@@ -636,37 +636,37 @@ Partial Friend Class frmMain
 1220:
                     End If
 1230:               strTestCode = ""
-1240:               If c.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = c.NetAcquireTestCode
+1240:               If oCodeMapping.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1250:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 1260:               strTestCode = ""
 1270:
                 Else
 1280:               If blnFLUA Then
-1290:                   If c.GetAnalyserTestCodeMapping("IAP") Then strTestCode = c.NetAcquireTestCode
+1290:                   If oCodeMapping.GetAnalyserTestCodeMapping("IAP") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1300:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSPosQualifier", "", ""))
 1310:
                     Else
-1320:                   If c.GetAnalyserTestCodeMapping("IAN") Then strTestCode = c.NetAcquireTestCode
+1320:                   If oCodeMapping.GetAnalyserTestCodeMapping("IAN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1330:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 1340:
                     End If
 1350:               strTestCode = ""
 1360:               If blnFLUB Then
-1370:                   If c.GetAnalyserTestCodeMapping("IBP") Then strTestCode = c.NetAcquireTestCode
+1370:                   If oCodeMapping.GetAnalyserTestCodeMapping("IBP") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1380:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSPosQualifier", "", ""))
 1390:
                     Else
-1400:                   If c.GetAnalyserTestCodeMapping("IBN") Then strTestCode = c.NetAcquireTestCode
+1400:                   If oCodeMapping.GetAnalyserTestCodeMapping("IBN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1410:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 1420:
                     End If
 1430:               strTestCode = ""
 1440:               If blnRSV Then
-1450:                   If c.GetAnalyserTestCodeMapping("IRP") Then strTestCode = c.NetAcquireTestCode
+1450:                   If oCodeMapping.GetAnalyserTestCodeMapping("IRP") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1460:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSPosQualifier", "", ""))
 1470:
                     Else
-1480:                   If c.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = c.NetAcquireTestCode
+1480:                   If oCodeMapping.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1490:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode, OptionSettings.GetOptionSetting("SARSFLURSVPLUSNegQualifier", "", ""))
 1500:
                     End If
@@ -693,10 +693,10 @@ Partial Friend Class frmMain
 1660:
                 Next
 1670:           If blnCPESCREEN Then
-1680:               If c.GetAnalyserTestCodeMapping("PCR2") Then strTestCode = c.NetAcquireTestCode
+1680:               If oCodeMapping.GetAnalyserTestCodeMapping("PCR2") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1690:
                 Else
-1700:               If c.GetAnalyserTestCodeMapping("CFN") Then strTestCode = c.NetAcquireTestCode
+1700:               If oCodeMapping.GetAnalyserTestCodeMapping("CFN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1710:
                 End If
 1720:           If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
@@ -723,12 +723,12 @@ Partial Friend Class frmMain
 1870:
                 Next
 1880:           If blnFLUA = False And blnFLUB = False And blnRSV = False Then
-1890:               If c.GetAnalyserTestCodeMapping("IABN") Then strTestCode = c.NetAcquireTestCode
+1890:               If oCodeMapping.GetAnalyserTestCodeMapping("IABN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1900:               If strTestCode = "" Then
-1910:                   If c.GetAnalyserTestCodeMapping("IAN") Then strTestCode = c.NetAcquireTestCode
+1910:                   If oCodeMapping.GetAnalyserTestCodeMapping("IAN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1920:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 1930:                   strTestCode = ""
-1940:                   If c.GetAnalyserTestCodeMapping("IBN") Then strTestCode = c.NetAcquireTestCode
+1940:                   If oCodeMapping.GetAnalyserTestCodeMapping("IBN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 1950:                   If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 1960:
                     Else
@@ -736,33 +736,33 @@ Partial Friend Class frmMain
 1980:
                     End If
 1990:               strTestCode = ""
-2000:               If c.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = c.NetAcquireTestCode
+2000:               If oCodeMapping.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2010:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2020:
                 Else
 2030:               If blnFLUA Then
-2040:                   If c.GetAnalyserTestCodeMapping("IAP") Then strTestCode = c.NetAcquireTestCode
+2040:                   If oCodeMapping.GetAnalyserTestCodeMapping("IAP") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2050:
                     Else
-2060:                   If c.GetAnalyserTestCodeMapping("IAN") Then strTestCode = c.NetAcquireTestCode
+2060:                   If oCodeMapping.GetAnalyserTestCodeMapping("IAN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2070:
                     End If
 2080:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2090:               strTestCode = ""
 2100:               If blnFLUB Then
-2110:                   If c.GetAnalyserTestCodeMapping("IBP") Then strTestCode = c.NetAcquireTestCode
+2110:                   If oCodeMapping.GetAnalyserTestCodeMapping("IBP") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2120:
                     Else
-2130:                   If c.GetAnalyserTestCodeMapping("IBN") Then strTestCode = c.NetAcquireTestCode
+2130:                   If oCodeMapping.GetAnalyserTestCodeMapping("IBN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2140:
                     End If
 2150:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2160:               strTestCode = ""
 2170:               If blnRSV Then
-2180:                   If c.GetAnalyserTestCodeMapping("IRP") Then strTestCode = c.NetAcquireTestCode
+2180:                   If oCodeMapping.GetAnalyserTestCodeMapping("IRP") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2190:
                     Else
-2200:                   If c.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = c.NetAcquireTestCode
+2200:                   If oCodeMapping.GetAnalyserTestCodeMapping("RSVN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2210:
                     End If
 2220:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
@@ -786,16 +786,16 @@ Partial Friend Class frmMain
 2350:
                 Next
 2360:           If blnNG1 = False And blnNG2 = False Then
-2370:               If c.GetAnalyserTestCodeMapping("NN") Then strTestCode = c.NetAcquireTestCode
+2370:               If oCodeMapping.GetAnalyserTestCodeMapping("NN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2380:
                 ElseIf blnNG1 = True And blnNG2 = False Then
-2390:               If c.GetAnalyserTestCodeMapping("NP1") Then strTestCode = c.NetAcquireTestCode
+2390:               If oCodeMapping.GetAnalyserTestCodeMapping("NP1") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2400:
                 ElseIf blnNG1 = False And blnNG2 = True Then
-2410:               If c.GetAnalyserTestCodeMapping("NP2") Then strTestCode = c.NetAcquireTestCode
+2410:               If oCodeMapping.GetAnalyserTestCodeMapping("NP2") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2420:
                 ElseIf blnNG1 = True And blnNG2 = True Then
-2430:               If c.GetAnalyserTestCodeMapping("NP12") Then strTestCode = c.NetAcquireTestCode
+2430:               If oCodeMapping.GetAnalyserTestCodeMapping("NP12") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2440:
                 End If
 2450:           If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
@@ -817,22 +817,22 @@ Partial Friend Class frmMain
 2570:
                 Next
 2580:           If blnVanA = False And blnVanB = False Then
-2590:               If c.GetAnalyserTestCodeMapping("VDN") Then strTestCode = c.NetAcquireTestCode
+2590:               If oCodeMapping.GetAnalyserTestCodeMapping("VDN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2600:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2610:               strTestCode = ""
 2620:
                 ElseIf blnVanA = True And blnVanB = False Then
-2630:               If c.GetAnalyserTestCodeMapping("PCR1") Then strTestCode = c.NetAcquireTestCode
+2630:               If oCodeMapping.GetAnalyserTestCodeMapping("PCR1") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2640:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2650:               strTestCode = ""
 2660:
                 ElseIf blnVanA = False And blnVanB = True Then
-2670:               If c.GetAnalyserTestCodeMapping("VDN") Then strTestCode = c.NetAcquireTestCode
+2670:               If oCodeMapping.GetAnalyserTestCodeMapping("VDN") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2680:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2690:               strTestCode = ""
 2700:
                 ElseIf blnVanA = True And blnVanB = True Then
-2710:               If c.GetAnalyserTestCodeMapping("PCR1") Then strTestCode = c.NetAcquireTestCode
+2710:               If oCodeMapping.GetAnalyserTestCodeMapping("PCR1") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2720:               If strTestCode <> "" Then AddIsolate(SampleID, strTestCode)
 2730:
                 End If
@@ -865,7 +865,7 @@ Partial Friend Class frmMain
                 Next
 
 2910:           If blnPCR027 = False And blnPCRBT = False And blnPCRTCD = False Then
-2920:               If c.GetAnalyserTestCodeMapping("PCRNEG") Then strTestCode = c.NetAcquireTestCode
+2920:               If oCodeMapping.GetAnalyserTestCodeMapping("PCRNEG") Then strTestCode = oCodeMapping.NetAcquireTestCode
 2930:               If strTestCode <> "" Then
 2940:                   If oList.GetList(strTestCode, "CDIFFPCR") Then
 2950:                       StrPCR = oList.Text
@@ -878,7 +878,7 @@ Partial Friend Class frmMain
 3000:
                     End If
 3010:               strTestCode = ""
-3020:               If c.GetAnalyserTestCodeMapping("PCRDETNEG") Then strTestCode = c.NetAcquireTestCode
+3020:               If oCodeMapping.GetAnalyserTestCodeMapping("PCRDETNEG") Then strTestCode = oCodeMapping.NetAcquireTestCode
 3030:               If strTestCode <> "" Then
 3040:                   If oList.GetList(strTestCode, "CDIFFPCRDETAIL") Then
 3050:                       StrPCRDetail = oList.Text
@@ -888,7 +888,7 @@ Partial Friend Class frmMain
                     End If
 3080:
                 Else
-3090:               If c.GetAnalyserTestCodeMapping("PCRPOS") Then strTestCode = c.NetAcquireTestCode
+3090:               If oCodeMapping.GetAnalyserTestCodeMapping("PCRPOS") Then strTestCode = oCodeMapping.NetAcquireTestCode
 3100:               If strTestCode <> "" Then
 3110:                   If oList.GetList(strTestCode, "CDIFFPCR") Then
 3120:                       StrPCR = oList.Text
@@ -902,10 +902,10 @@ Partial Friend Class frmMain
                     End If
 3180:               strTestCode = ""
 3190:               If blnPCR027 = True Then
-3200:                   If c.GetAnalyserTestCodeMapping("PCRDET027") Then strTestCode = c.NetAcquireTestCode
+3200:                   If oCodeMapping.GetAnalyserTestCodeMapping("PCRDET027") Then strTestCode = oCodeMapping.NetAcquireTestCode
 3210:
                     Else
-3220:                   If c.GetAnalyserTestCodeMapping("PCRDETNON027") Then strTestCode = c.NetAcquireTestCode
+3220:                   If oCodeMapping.GetAnalyserTestCodeMapping("PCRDETNON027") Then strTestCode = oCodeMapping.NetAcquireTestCode
 3230:
                     End If
 3240:               If strTestCode <> "" Then
