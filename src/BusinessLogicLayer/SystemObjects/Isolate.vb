@@ -12,9 +12,6 @@ Public Class Isolate
     Private _UserName As String
     Private _RecordDateTime As Date
 
-    ''' <summary>
-    ''' The member order fixes the values Save tests for: Add is 0 and Update is 1.
-    ''' </summary>
     Public Enum ESaveAction
         ESaveActionAdd
         ESaveActionUpdate
@@ -193,20 +190,16 @@ Public Class Isolate
         Return True
     End Function
 
-    ''' <summary>
-    ''' The Select Case tests the numbers 0 and 1, so it depends on ESaveActionAdd being 0 and
-    ''' ESaveActionUpdate being 1. Reordering the enum would swap insert and update.
-    ''' </summary>
     Public Function Save(SaveAction As ESaveAction) As Boolean
         Dim SQL As String = ""
 
         Select Case SaveAction
-            Case 0
+            Case ESaveAction.ESaveActionAdd
                 ' HealthLink is a Boolean converted to its string form before being quoted, so the
                 ' column receives the text True or False.
                 SQL = "INSERT INTO [dbo].[Isolates] ([SampleID], [IsolateNumber], [OrganismGroup], [OrganismName], [Qualifier], [HealthLink], [UserName], [RecordDateTime]) " & _
                     " VALUES (" & SampleID & ", " & IsolateNumber & ", '" & AddTicks(OrganismGroup) & "', '" & AddTicks(OrganismName) & "', '" & AddTicks(Qualifier) & "', '" & AddTicks(HealthLink) & "', '" & AddTicks(UserName) & "', '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "') "
-            Case 1
+            Case ESaveAction.ESaveActionUpdate
                 ' SampleID and IsolateNumber appear both in SET and in WHERE with the same values,
                 ' so an update can never move a record to another key.
                 SQL = "UPDATE [dbo].[Isolates] SET [SampleID] = " & SampleID & ", [IsolateNumber] = " & IsolateNumber & ", [OrganismGroup] = '" & AddTicks(OrganismGroup) & "', [OrganismName] = '" & AddTicks(OrganismName) & "', [Qualifier] = '" & AddTicks(Qualifier) & "', [HealthLink] = '" & AddTicks(HealthLink) & "', [UserName] = '" & AddTicks(UserName) & "', [RecordDateTime] = '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "' WHERE [SampleID] = " & SampleID & " AND [IsolateNumber] = " & IsolateNumber

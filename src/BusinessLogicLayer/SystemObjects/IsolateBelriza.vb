@@ -18,9 +18,6 @@ Public Class IsolateBelriza
     Private _NonReportable As Byte
     Private _RecordDateTime As Date
 
-    ''' <summary>
-    ''' As in Isolate, Save relies on Add being 0 and Update being 1.
-    ''' </summary>
     Public Enum ESaveAction
         ESaveActionAdd
         ESaveActionUpdate
@@ -242,14 +239,14 @@ Public Class IsolateBelriza
         Dim SQL As String = ""
 
         Select Case SaveAction
-            Case 0
+            Case ESaveAction.ESaveActionAdd
                 ' Valid and NonReportable are written as unquoted numbers, and Healthlink as 1 or
                 ' 0 rather than as text.
                 SQL = "INSERT INTO [dbo].[Isolates] ([SampleID], [IsolateNumber], [OrganismGroup], [OrganismName], [Qualifier], [Valid], [UserName], [Healthlink], [NonReportable], [RecordDateTime]) " &
                   " VALUES (" & Me.SampleID & ", " & Me.IsolateNumber & ", '" & AddTicks(Me.OrganismGroup) & "', '" &
                   AddTicks(OrganismName) & "', '" & AddTicks(Qualifier) & "', " & Valid & ", '" & AddTicks(UserName) &
                   "', " & IIf(Healthlink, 1, 0) & ", " & NonReportable & ", '" & RecordDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "') "
-            Case 1
+            Case ESaveAction.ESaveActionUpdate
                 SQL = "UPDATE [dbo].[Isolates] SET " & "[SampleID] = " & SampleID & ", " &
                     "[IsolateNumber] = " & IsolateNumber & ", " & "[OrganismGroup] = '" & AddTicks(OrganismGroup) &
                     "', " & "[OrganismName] = '" & AddTicks(OrganismName) & "', " & "[Qualifier] = '" & AddTicks(Qualifier) &
