@@ -964,7 +964,7 @@ Partial Friend Class frmMain
                 End If
 150:            If blnAdd Then
 160:                Isolate.SampleID = SampleID
-170:                Isolate.IsolateNumber = BusinessLogicLayer.SystemObjects.IsolateBelriza.GetMaxIsolateNumber(SampleID)
+170:                Isolate.IsolateNumber = BusinessLogicLayer.SystemObjects.IsolateBelriza.GetFirstFreeIsolateNumber(SampleID)
 180:                Isolate.OrganismGroup = oOrganism.GroupName
 190:                Isolate.OrganismName = oOrganism.Name
 200:                Isolate.Qualifier = Qualifier
@@ -997,7 +997,7 @@ Partial Friend Class frmMain
 70:             ExecuteNonQuery(CommandType.Text, strSQL)
 80:             Dim objIsolate As New BusinessLogicLayer.SystemObjects.IsolateBelriza
 90:             objIsolate.SampleID = FullMSampleID
-100:            objIsolate.IsolateNumber = BusinessLogicLayer.SystemObjects.IsolateBelriza.GetMaxIsolateNumber(FullMSampleID)
+100:            objIsolate.IsolateNumber = BusinessLogicLayer.SystemObjects.IsolateBelriza.GetFirstFreeIsolateNumber(FullMSampleID)
 110:            objIsolate.OrganismGroup = oOrganism.GroupName
 120:            objIsolate.OrganismName = oOrganism.Name
 130:            objIsolate.Qualifier = Qualifier

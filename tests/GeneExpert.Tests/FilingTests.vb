@@ -154,9 +154,9 @@ Public Class FilingTests
     End Sub
 
     <Fact>
-    Public Sub GetMaxIsolateNumberGivesTheFirstFreeSlotThenTheNumberAfterTheFour()
+    Public Sub GetFirstFreeIsolateNumberGivesTheFirstFreeSlotThenTheNumberAfterTheFour()
         CloseForm(OpenForm())
-        Assert.Equal(1, IsolateBelriza.GetMaxIsolateNumber("30001"))
+        Assert.Equal(1, IsolateBelriza.GetFirstFreeIsolateNumber("30001"))
         Dim add = Sub(number As Integer)
                       Dim isolate As New IsolateBelriza With {.SampleID = 30001, .IsolateNumber = number, .OrganismName = "Organism " & number, .RecordDateTime = Now}
                       Assert.True(isolate.Save(IsolateBelriza.ESaveAction.ESaveActionAdd))
@@ -164,9 +164,9 @@ Public Class FilingTests
         For Each number In {1, 2, 4}
             add(number)
         Next
-        Assert.Equal(3, IsolateBelriza.GetMaxIsolateNumber("30001"))
+        Assert.Equal(3, IsolateBelriza.GetFirstFreeIsolateNumber("30001"))
         add(3)
-        Assert.Equal(5, IsolateBelriza.GetMaxIsolateNumber("30001"))
+        Assert.Equal(5, IsolateBelriza.GetFirstFreeIsolateNumber("30001"))
     End Sub
 
     <Fact>
@@ -199,7 +199,7 @@ Public Class FilingTests
             Assert.Equal(found, Isolate.IsolateExists(sample, 1))
             Assert.Equal(found, Isolate.IsolateExists(sample, "SARS-CoV-2 RNA detected"))
             Assert.Equal(found, IsolateBelriza.IsolateBelrizaExists(sample, 1))
-            Assert.Equal(If(found, 2, 1), IsolateBelriza.GetMaxIsolateNumber(sample.ToString()))
+            Assert.Equal(If(found, 2, 1), IsolateBelriza.GetFirstFreeIsolateNumber(sample.ToString()))
             Assert.Equal(found, Observation.ObservationExists(sample, "MicroCS"))
             Assert.Equal(found, PrintValidLog.PrintValidLogExists(sample, "M"))
             Assert.Equal(found, AnalyserTestCodeMapping.AnalyserTestCodeMappingExists("COV2POS" & code))

@@ -293,13 +293,13 @@ Public Class IsolateBelriza
     End Function
 
     ''' <summary>
-    ''' Despite the name, returns the lowest free isolate slot from 1 to 4 for the sample. For
+    ''' Returns the lowest free isolate slot from 1 to 4 for the sample. For
     ''' example, stored numbers 1, 2 and 4 fill Arr as {1, 2, 0, 4}, so 3 is returned. With no rows,
     ''' 1 is returned, and with all four taken, 5.
     ''' </summary>
-    Public Shared Function GetMaxIsolateNumber(SampleID As String) As Integer
+    Public Shared Function GetFirstFreeIsolateNumber(SampleID As String) As Integer
         '************************************************************************
-        'Name:GetMaxIsolateNumber
+        'Name:GetFirstFreeIsolateNumber
         'Parameters:
         'Returns:Integer
         'Description: - Returns the first free isolate number
@@ -346,13 +346,13 @@ Public Class IsolateBelriza
                 iStep = 170
             Next
             iStep = 180
-            GetMaxIsolateNumber = Ret
+            GetFirstFreeIsolateNumber = Ret
         Catch ex As Exception
             iStep = 200
-            ErrorLog.LogError("IsolateBelriza", "GetMaxIsolateNumber", Err.Erl, Err.Description, "", "")
+            ErrorLog.LogError("IsolateBelriza", "GetFirstFreeIsolateNumber", Err.Erl, Err.Description, "", "")
             iStep = 210
             ' 0 is never a valid slot, so callers can tell a failure from a real isolate number.
-            GetMaxIsolateNumber = 0
+            GetFirstFreeIsolateNumber = 0
         Finally
             If Not Reader Is Nothing Then Reader.Close()
         End Try
