@@ -15,7 +15,7 @@ Module ErrorLog
 10:
         Dim strInsert As String
 20:
-        Dim strDBName As String, strMachineName As String, strVersion As String
+        Dim strUserName As String, strMachineName As String, strVersion As String
 30:
         Dim cnxnErrorLog As OleDbConnection
 40:
@@ -24,7 +24,7 @@ Module ErrorLog
         Try
 60:
             ' This value is written to the UserName column of both the insert and the update.
-            strDBName = Replace("GeneExpert", "'", "''")
+            strUserName = CurrentUserName
 70:
             SQLStatement = Replace(SQLStatement, "'", "''")
 80:
@@ -57,7 +57,7 @@ Module ErrorLog
                 "           '" & ErrorLineNumber & "', " &
                 "           '" & SQLStatement & "', " &
                 "           '" & ErrorDescription & "', " &
-                "           '" & strDBName & "', " &
+                "           '" & strUserName & "', " &
                 "           '" & strMachineName & "', " &
                 "           getdate() , " &
                 "           '" & Replace(EventDesc, "'", "''") & "', " &
@@ -73,7 +73,7 @@ Module ErrorLog
                 "  ErrorDescription = '" & ErrorDescription & "', " &
                 "  MachineName = '" & strMachineName & "', " &
                 "  DateTime = getdate(), " &
-                "  UserName = '" & strDBName & "', " &
+                "  UserName = '" & strUserName & "', " &
                 "  EventCounter = COALESCE(EventCounter, 0) + 1, " &
                 "  AppName = '" & My.Application.Info.AssemblyName & "' " &
                 "  WHERE ModuleName = '" & ModuleName & "' " &

@@ -63,9 +63,9 @@ Module modGeneExpert
     ''' <summary>
     ''' Doubles single quotes, then trims spaces at both ends, so " O'Neil " becomes "O''Neil".
     ''' </summary>
-    Public Function AddTicks(ByVal strIP As String) As String
+    Public Function AddTicks(ByVal strText As String) As String
         '10:
-        AddTicks = Trim(Replace(strIP, "'", "''"))
+        AddTicks = Trim(Replace(strText, "'", "''"))
         '20:
     End Function
 
