@@ -148,7 +148,7 @@ Public Class ResultRecord
 
         Dim AReadingArr() As String
         Dim ARecordArr() As String
-        Dim AReading As String
+        Dim RecordType As String
         Dim ErrorLocation As Integer = 10
 
         ' Split is zero-based and the record-type letter is field 0, so index 2 is the third
@@ -158,11 +158,11 @@ Public Class ResultRecord
         'A typical Result record is:
         '<STX>R|<FRAME>|<TARGET>^<Fam>^<Name>^^^<RFU>|<ABORT>^<ERROR>|<ANALYTE>|<RESULT>|<UNITS>|<POS RANGE>|<LIS FLAG>|<ABBOTT FLAG>|<R STATUS>|<C STATUS>|<QUA1>^<QUA2>|<OPERATOR>|<INPUTS>|<DATE/TIME>^<CARTERGENT><TAB><#CC Reading<CR>
         ErrorLocation = 30
-        AReading = Mid(s, 1, 1)
+        RecordType = Mid(s, 1, 1)
         ErrorLocation = 40
         Try
             ErrorLocation = 50
-            Select Case AReading
+            Select Case RecordType
                 Case "Q"
                     ErrorLocation = 60
                     m_SampleID = ARecordArr(2)
@@ -229,7 +229,6 @@ Public Class ResultRecord
                             ErrorLocation = 320
                         Case Else
                             ErrorLocation = 330
-                            m_Flag = m_Flag
                             ErrorLocation = 340
                     End Select
                     ErrorLocation = 350
