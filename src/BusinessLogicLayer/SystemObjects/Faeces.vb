@@ -971,7 +971,6 @@ Namespace SystemObjects
 		''' is whatever ExecuteNonQuery returns.
 		''' </summary>
 		Public Function Save(SaveAction As Faeces.ESaveAction) As Boolean
-			Dim result As Boolean
 			Dim sSQL As String = ""
 			Select Case SaveAction
 				Case ESaveAction.ESaveActionAdd
@@ -996,8 +995,7 @@ Namespace SystemObjects
             ' The statement is traced before it runs. The trace therefore exists even when the
             ' execution throws.
             LogTrace(sSQL, "")
-            result = ExecuteNonQuery(CommandType.Text, sSQL)
-            Return result
+            Return ExecuteNonQuery(CommandType.Text, sSQL)
         End Function
 
 		''' <summary>

@@ -131,12 +131,10 @@ Public Class List
     ''' Returns every row with no filter and no ORDER BY, so ListOrder is not applied here.
     ''' </summary>
     Public Shared Function GetListList() As ListCollection
-        Dim ListCollection As ListCollection
         Dim ListReader As SqlDataReader
         Dim SqlStatement As String = "SELECT * FROM Lists"
         ListReader = ExecuteDataReader(CommandType.Text, SqlStatement)
-        ListCollection = PopulateListList(ListReader)
-        Return ListCollection
+        Return PopulateListList(ListReader)
     End Function
 #End Region
 
@@ -192,8 +190,7 @@ Public Class List
                                     ", [InUse] = '" & AddTicks(InUse) & "', [Default] = '" & AddTicks([Def]) & _
                                     "' " & " WHERE [Code] = '" & AddTicks(Code) & "' " & " AND [ListType] = '" & AddTicks(ListType) & "' "
         End Select
-        Dim success As Boolean = ExecuteNonQuery(CommandType.Text, sqlStatement)
-        Return success
+        Return ExecuteNonQuery(CommandType.Text, sqlStatement)
     End Function
 
     ''' <summary>

@@ -120,12 +120,10 @@ Public Class Observation
 	''' Returns every observation for every sample, with no filter and no ordering.
 	''' </summary>
 	Public Shared Function GetObservationList() As ObservationCollection
-		Dim ObservationCollection As ObservationCollection
 		Dim ObservationReader As SqlDataReader
 		Dim SqlStatement As String = "SELECT * FROM Observations"
 		ObservationReader = ExecuteDataReader(CommandType.Text, SqlStatement)
-		ObservationCollection = PopulateObservationList(ObservationReader)
-		Return ObservationCollection
+		Return PopulateObservationList(ObservationReader)
 	End Function
 #End Region
 
@@ -180,8 +178,7 @@ Public Class Observation
                 sqlStatement = "UPDATE [dbo].[Observations] SET [SampleID] = " & SampleID & ", [Discipline] = '" & AddTicks(Discipline) & "', [Comment] = '" & AddTicks(Comment) & "', [UserName] = '" & AddTicks(UserName) & "', [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                                 "' WHERE [SampleID] = " & SampleID & " AND [Discipline] = '" & AddTicks(Discipline) & "' "
         End Select
-        Dim success As Boolean = ExecuteNonQuery(CommandType.Text, sqlStatement)
-        Return success
+        Return ExecuteNonQuery(CommandType.Text, sqlStatement)
     End Function
 
     ''' <summary>

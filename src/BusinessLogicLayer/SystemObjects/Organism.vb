@@ -148,7 +148,6 @@ Public Class Organism
     ''' Returns all rows with no ORDER BY, so ListOrder is not applied here.
     ''' </summary>
     Public Shared Function GetOrganismList() As OrganismCollection
-        Dim OrganismCollection As OrganismCollection
         Dim OrganismReader As SqlDataReader
 
         Dim SqlStatement As String = "SELECT * FROM Organisms"
@@ -156,10 +155,7 @@ Public Class Organism
         OrganismReader = ExecuteDataReader(CommandType.Text, SqlStatement)
 
 
-        OrganismCollection = PopulateOrganismList(OrganismReader)
-
-
-        Return OrganismCollection
+        Return PopulateOrganismList(OrganismReader)
     End Function
 
 #End Region
@@ -215,8 +211,7 @@ Public Class Organism
                 sqlStatement = "UPDATE [dbo].[Organisms] SET [Name] = '" & AddTicks(Name) & "', [GroupName] = '" & AddTicks(GroupName) & "', [ListOrder] = " & ListOrder & ", [Code] = '" & AddTicks(Code) & "', [ShortName] = '" & AddTicks(ShortName) & "', [ReportName] = '" & AddTicks(ReportName) & _
                      "' WHERE [Code] = '" & AddTicks(Code) & "' "
         End Select
-        Dim success As Boolean = ExecuteNonQuery(CommandType.Text, sqlStatement)
-        Return success
+        Return ExecuteNonQuery(CommandType.Text, sqlStatement)
 
     End Function
     ''' <summary>

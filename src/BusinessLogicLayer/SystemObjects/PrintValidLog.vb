@@ -210,7 +210,6 @@ Public Class PrintValidLog
     ''' sent as 01/Jan/0001 00:00:00. SignOff is sent as quoted text rather than a number.
     ''' </summary>
     Public Function Save(ByVal SaveAction As ESaveAction) As Boolean
-        Dim ReturnValue As Boolean
         Dim SQLStmt As String = ""
 
         Select Case SaveAction
@@ -243,9 +242,7 @@ Public Class PrintValidLog
                     "', [SignOffDateTime] = '" & SignOffDateTime.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & _
                     "' WHERE [SampleID] = " & SampleID & " AND [Department] = '" & AddTicks(Department) & "' "
         End Select
-        ' The result of ExecuteNonQuery is converted to this method's Boolean return value.
-        ReturnValue = ExecuteNonQuery(CommandType.Text, SQLStmt)
-        Return ReturnValue
+        Return ExecuteNonQuery(CommandType.Text, SQLStmt)
     End Function
     ''' <summary>
     ''' True when IsDataReaderOK accepts the reader for the matching rows. Any exception is logged
