@@ -980,7 +980,7 @@ Namespace SystemObjects
 					' for example 05/Mar/yyyy 14:07:09. The server must parse that text back into
 					' a date. The month abbreviation is English whatever the culture.
 					sSQL = "INSERT INTO [dbo].[Faeces] ([SampleID], [DateTimeOfRecord], [PCR], [PCRDetail]) " &
-					" VALUES (" & "" & SampleID & ", '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & AddTicks(PCR) & "', '" & AddTicks(PCRDetail) & "') "
+					" VALUES (" & SampleID & ", '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', '" & AddTicks(PCR) & "', '" & AddTicks(PCRDetail) & "') "
 
 				' The update touches the same four columns only. Other results already stored on
 				' the row are left as they are, even if this instance holds different values for
@@ -989,7 +989,7 @@ Namespace SystemObjects
                     ' SampleID is set to the same value it is matched on, so the key never
                     ' actually changes. Every row sharing that SampleID is rewritten.
                     sSQL = "UPDATE [dbo].[Faeces] " &
-                    "SET [SampleID] = " & "" & SampleID & ", [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', [PCR] = '" & AddTicks(PCR) & "', [PCRDetail] = '" & AddTicks(PCRDetail) & "' WHERE [SampleID] = " & SampleID
+                    "SET [SampleID] = " & SampleID & ", [DateTimeOfRecord] = '" & DateTimeOfRecord.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "', [PCR] = '" & AddTicks(PCR) & "', [PCRDetail] = '" & AddTicks(PCRDetail) & "' WHERE [SampleID] = " & SampleID
 
             End Select
             ' The statement is traced before it runs. The trace therefore exists even when the
