@@ -15,8 +15,6 @@ Imports Xunit
 ''' the form's socket events arrive through its message loop.
 ''' </summary>
 Friend Module Lab
-    Public Const STX As String = ChrW(2), ETX As String = ChrW(3), EOT As String = ChrW(4)
-    Public Const ENQ As String = ChrW(5), ACK As String = ChrW(6), ETB As String = ChrW(23)
     Private _standIn As Process
 
     Public Sub EnsureDatabase()
