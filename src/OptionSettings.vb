@@ -11,32 +11,32 @@ Module OptionSettings
        Optional ByVal UserName As String = "")
 10:
         Dim strSQL As String = ""
-        Dim strTicks As String
-        Dim strTicks2 As String
+        Dim strContents As String
+        Dim strUserName As String
 20:
         Try
 30:
             ' Escape tick characters in VB - replace ' with '' ...
-            strTicks = AddTicks(Contents)
+            strContents = AddTicks(Contents)
 40:
-            strTicks2 = AddTicks(UserName)
+            strUserName = AddTicks(UserName)
 50:
             Description = Replace(Description, "'", "''")
             ' UserName is matched exactly here, so a row whose UserName is NULL is not matched by
             ' this statement.
             strSQL = "IF EXISTS (SELECT * FROM Options WHERE " & _
                "           Description = '" & Description & "'" & _
-               "            AND UserName = '" & strTicks2 & "')" & _
+               "            AND UserName = '" & strUserName & "')" & _
                "   UPDATE Options" & _
-               "   SET Contents = '" & strTicks & "'" & _
+               "   SET Contents = '" & strContents & "'" & _
                "   WHERE Description = '" & Description & "'" & _
-               "   AND UserName = '" & strTicks2 & "' ELSE" & _
+               "   AND UserName = '" & strUserName & "' ELSE" & _
                "   INSERT INTO Options " & _
                "  (Description, Contents, UserName )" & _
                " VALUES (" & _
                "   '" & Description & "'," & _
-               "   '" & strTicks & "'," & _
-               "   '" & strTicks2 & "')"
+               "   '" & strContents & "'," & _
+               "   '" & strUserName & "')"
 60:
             ExecuteNonQuery(CommandType.Text, strSQL)
 70:
