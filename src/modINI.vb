@@ -11,7 +11,7 @@ Module modINI
 
     Public CnxnString As String = ""
     Public SiteName As String = ""
-    Public CnxnString2 As String = ""
+    Public SqlClientCnxnString As String = ""
 
     Public Connection As SqlConnection = New SqlConnection()
     ''' <summary>
@@ -45,14 +45,14 @@ Module modINI
 90:
             ' MultipleActiveResultSets lets a new command run on the shared Connection while a
             ' reader from ExecuteDataReader is still open.
-            CnxnString2 = "Server=" & strServer & ";MultipleActiveResultSets=true" & ";Database=" & strDatabase & ";User ID=" & GetUID() & _
+            SqlClientCnxnString = "Server=" & strServer & ";MultipleActiveResultSets=true" & ";Database=" & strDatabase & ";User ID=" & GetUID() & _
                 ";Password=" & GetPass() & ";"
 100:
             ' Open the DB connection...
             With Connection
 110:
                 ' set the connection string
-                .ConnectionString = CnxnString2
+                .ConnectionString = SqlClientCnxnString
 120:
                 ' open the connection
                 .Open()
